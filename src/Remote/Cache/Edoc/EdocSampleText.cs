@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.Cache.Edoc
+{
+    [Serializable]
+    public class EdocSampleText : DAL.Cache.CommonRule<DAL.Entity.EdocSampleText>
+    {
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.Cache.SysLanguage
+{
+    [Serializable]
+    public class SysFormsMain : DAL.Cache.CommonRule<DAL.Entity.SysFormsMain>
+    {
+    }
+}

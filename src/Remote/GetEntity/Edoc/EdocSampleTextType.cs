@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.GetEntity.Edoc
+{
+    [Serializable]
+    public class EdocSampleTextType : DAL.Common.GetEntity<DAL.Entity.EdocSampleTextType>
+    {
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.GetEntity.Edoc
+{
+    [Serializable]
+    public class EdocSampleType : DAL.Common.GetEntity<DAL.Entity.EdocSampleType>
+    {
+    }
+}

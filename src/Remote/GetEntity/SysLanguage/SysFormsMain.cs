@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.GetEntity.SysLanguage
+{
+    [Serializable]
+    public class SysFormsMain : DAL.Common.GetEntity<DAL.Entity.SysFormsMain>
+    {
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.GetEntity.SysLanguage
+{
+    [Serializable]
+    public class SysLanguageEnum : DAL.Common.GetEntity<DAL.Entity.SysLanguageEnum>
+    {
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace Remote.GetEntity.SysLanguage
+{
+    [Serializable]
+    public class SysWebContent : DAL.Common.GetEntity<DAL.Entity.SysWebContent>
+    {
+    }
+}

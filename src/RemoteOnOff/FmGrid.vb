@@ -1,0 +1,150 @@
+Imports System.IO
+
+Namespace RemoteOnOff
+Public Class FmGrid
+    Private mXMLpath As String = "GridData.xml"
+    Public Event selected(ByVal RowIndex As Integer)
+    Private mWS As String
+    Private mIP As String
+    Private mMAC As String
+    Private mUSER As String
+    Private mPW As String
+
+    Property WS As String
+        Get
+            Return mWS
+        End Get
+        Set(ByVal val As String)
+            mWS = val
+        End Set
+    End Property
+
+    Property IP As String
+        Get
+            Return mIP
+        End Get
+        Set(ByVal val As String)
+            mIP = val
+        End Set
+    End Property
+
+    Property MAC As String
+        Get
+            Return mMAC
+        End Get
+        Set(ByVal val As String)
+            mMAC = val
+        End Set
+    End Property
+
+    Property USER As String
+        Get
+            Return mUSER
+        End Get
+        Set(ByVal val As String)
+            mUSER = val
+        End Set
+    End Property
+
+    Property PW As String
+        Get
+            Return mPW
+        End Get
+        Set(ByVal val As String)
+            mPW = val
+        End Set
+    End Property
+    Friend Sub quit()
+        Me.Close()
+    End Sub
+
+    Private Sub DGV1_CellClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV1.CellClick
+        '行ヘッダーが選択された場合を除外
+        If e.RowIndex = -1 Then Exit Sub
+
+        ' Details are copied only in view mode; in edit mode the event still fires, but the
+        ' properties keep the last row read in view mode.
+        If Me.DGV1.ReadOnly Then
+            Me.mWS = Me.DGV1.Item("colWS", e.RowIndex).Value
+            Me.mIP = Me.DGV1.Item("colIP", e.RowIndex).Value
+            Me.mMAC = Me.DGV1.Item("colMAC", e.RowIndex).Value
+            Me.mUSER = Me.DGV1.Item("colUSER", e.RowIndex).Value
+            Me.mPW = Me.DGV1.Item("colPW", e.RowIndex).Value
+        End If
+
+        ' Handlers should read WS, IP and the other properties.
+        RaiseEvent selected(e.RowIndex)
+    End Sub
+
+    Private Sub DataGridView1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV1.CellContentClick
+
+
+        ' NewRowIndex excludes the blank new-row placeholder, and is -1 when rows cannot be added,
+        ' so nothing is removed then.
+        If e.RowIndex < Me.DGV1.NewRowIndex And Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
+            Me.DGV1.Rows.RemoveAt(e.RowIndex)
+        End If
+    End Sub
+
+    Private Sub FmGrid_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Edits reach the file only here, on every close. The relative path resolves against the
+        ' current working directory.
+        Ds1.WriteXml(mXMLpath)
+    End Sub
+
+    Private Sub FmGrid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        If File.Exists(mXMLpath) Then
+            Try
+                Ds1.ReadXml(mXMLpath)
+            Catch ex As Exception
+                ' A read failure only shows a message, and the form opens with whatever rows were
+                ' read.
+                MsgBox("XMLファイルを読めません", MsgBoxStyle.Critical, "")
+
+            End Try
+        End If
+
+        With Me.DGV1
+            .ReadOnly = True
+            .AllowUserToAddRows = False
+            .AllowUserToDeleteRows = False
+            .Columns("del").Visible = False
+        End With
+        ' The designer leaves this unchecked, so this fires CheckedChanged and shows passwords.
+        CbPW.Checked = True
+        BtEdit.Text = "編集"
+    End Sub
+
+    Private Sub BtEdit_Click(sender As Object, e As EventArgs) Handles BtEdit.Click
+        ' The mode is tracked by the button caption, so these texts must match the ones set in
+        ' Load exactly.
+        If BtEdit.Text = "編集" Then
+            With DGV1
+                .ReadOnly = False
+                .AllowUserToAddRows = True
+                .AllowUserToDeleteRows = True
+                .Columns("del").Visible = True
+            End With
+            BtEdit.Text = "編集終了"
+        Else
+            With DGV1
+                .ReadOnly = True
+                .AllowUserToAddRows = False
+                .AllowUserToDeleteRows = False
+                .Columns("del").Visible = False
+            End With
+            BtEdit.Text = "編集"
+        End If
+
+    End Sub
+
+    Private Sub CbPW_CheckedChanged(sender As Object, e As EventArgs) Handles CbPW.CheckedChanged
+        If CbPW.Checked Then
+            DGV1.Columns("colPW").Visible = True
+        Else
+            DGV1.Columns("colPW").Visible = False
+        End If
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,7 @@
+using lormeRex;
+
+namespace wyVspc
+{
+    public delegate bool VspcRecvCallBack(string gwSn, int ifType, byte[] recvData, int dataLen);
+
+}
