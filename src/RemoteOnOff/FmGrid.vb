@@ -82,7 +82,8 @@ Public Class FmGrid
         ' NewRowIndex excludes the blank new-row placeholder, and is -1 when rows cannot be added,
         ' so nothing is removed then.
         If e.RowIndex < Me.DGV1.NewRowIndex And Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
-            Me.DGV1.Rows.RemoveAt(e.RowIndex)
+            ' Removed through the binding source, so that the row leaves Dt1 and the file too.
+            Me.Dt1BindingSource.RemoveAt(e.RowIndex)
         End If
     End Sub
 

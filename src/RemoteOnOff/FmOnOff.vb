@@ -73,9 +73,10 @@ Public Class FmOnOff
             ' ローカルネットワーク内へ送られる場合は 255.255.255.255へ
             ' 外部ネットへ送る場合は、行き先のプロバイダでブロードキャストアドレス取得する必要あり
             ' （許容するプロバイダなら）、XXX.XXX.XXX.255 へ
+            ' 送信先は My.Settings.WolAddress（既定 255.255.255.255）
             Dim Port As Integer = 7779
             Dim destIP As System.Net.IPAddress = _
-                System.Net.IPAddress.Parse("255.255.255.255")
+                System.Net.IPAddress.Parse(My.Settings.WolAddress)
 
             Dim ep As New System.Net.IPEndPoint(destIP, Port)
             Dim uc As New System.Net.Sockets.UdpClient()

@@ -1,0 +1,69 @@
+#!/usr/bin/env bash
+# ./build.sh              install what is missing, build everything, run every test
+# ./build.sh onoff        start RemoteOnOff under Mono and Xvfb with its stand-ins
+# ./build.sh remote       start Remote under Mono and Xvfb with its stand-ins
+set -u
+cd "$(dirname "$0")"
+ROOT=$PWD
+export DISPLAY=${DISPLAY:-:99} MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+
+install() {
+  local need=""
+  for c in mono:mono-complete Xvfb:xvfb xauth:xauth xdotool:xdotool; do
+    command -v "${c%%:*}" >/dev/null || need="$need ${c#*:}"
+  done
+  if [ -n "$need" ]; then
+    apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q $need fonts-wqy-microhei >/dev/null
+  fi
+}
+
+xvfb() {
+  xdpyinfo -display "$DISPLAY" >/dev/null 2>&1 || xdotool getmouselocation >/dev/null 2>&1 || {
+    Xvfb "$DISPLAY" -screen 0 1280x1024x24 >/dev/null 2>&1 &
+    sleep 2
+  }
+}
+
+build() {
+  dotnet build -v q -nologo stubs/WbemScripting/WbemScripting.vbproj &&
+  dotnet build -v q -nologo tests/RemoteOnOff.Tests/RemoteOnOff.Tests.vbproj
+}
+
+# Lays the WMI stand-in and a launcher named RemoteOnOff beside RemoteOnOff.exe. The launcher is
+# Mono itself under the program's name, so that a second start finds the first by its process name.
+layout_onoff() {
+  cp stubs/WbemScripting/bin/Debug/net48/WbemScripting.dll stubs/WbemScripting/machines.txt "$1/"
+  cp "$(readlink -f "$(command -v mono)")" "$1/RemoteOnOff"
+  sed -i 's#<value>255.255.255.255</value>#<value>127.0.0.1</value>#' "$1/RemoteOnOff.exe.config"
+}
+
+runner() {
+  local out
+  out=$(mono "$(dotnet nuget locals global-packages -l | sed "s/^[^:]*: //")/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" "$1" -parallel none -noshadow 2>&1)
+  echo "$out" | grep -v '^\s*$' | tail -40 >&2
+  echo "$out" | sed -n 's/.*Total: \([0-9]*\), Errors: [0-9]*, Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3/p' | tail -1
+}
+
+case "${1:-test}" in
+  test)
+    install; xvfb
+    build || { echo "0 passed, 1 failed"; exit 1; }
+    t=tests/RemoteOnOff.Tests/bin/Debug/net48
+    layout_onoff "$t"; rm -f "$t/shutdown.log"
+    passed=0; failed=0
+    for dll in "$t/RemoteOnOff.Tests.dll"; do
+      read -r total fail skip <<<"$(runner "$dll")"
+      total=${total:-0}; fail=${fail:-1}
+      [ "$total" -gt 0 ] || fail=1
+      passed=$((passed + total - fail - ${skip:-0})); failed=$((failed + fail))
+    done
+    echo "$passed passed, $failed failed"
+    [ "$failed" -eq 0 ]
+    ;;
+  onoff)
+    install; xvfb
+    dotnet build -v q -nologo src/App.vbproj && dotnet build -v q -nologo stubs/WbemScripting/WbemScripting.vbproj || exit 1
+    layout_onoff src/bin/Debug/net48
+    cd src/bin/Debug/net48 && exec ./RemoteOnOff RemoteOnOff.exe "${@:2}"
+    ;;
+esac
