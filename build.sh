@@ -9,7 +9,7 @@ export DISPLAY=${DISPLAY:-:99} MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTN
 
 install() {
   local need=""
-  for c in mono:mono-complete Xvfb:xvfb xauth:xauth xdotool:xdotool; do
+  for c in mono:mono-complete Xvfb:xvfb xauth:xauth xdotool:xdotool openvpn:openvpn gcc:gcc; do
     command -v "${c%%:*}" >/dev/null || need="$need ${c#*:}"
   done
   if [ -n "$need" ]; then
@@ -26,7 +26,15 @@ xvfb() {
 
 build() {
   dotnet build -v q -nologo stubs/WbemScripting/WbemScripting.vbproj &&
-  dotnet build -v q -nologo tests/RemoteOnOff.Tests/RemoteOnOff.Tests.vbproj
+  dotnet build -v q -nologo tests/RemoteOnOff.Tests/RemoteOnOff.Tests.vbproj &&
+  dotnet build -v q -nologo tests/Remote.Tests/Remote.Tests.csproj
+}
+
+# Lays what Remote needs from stubs/ beside Remote.exe: the INI calls of kernel32, and the VPN
+# server stand-in's CA certificate for the client configuration.
+layout_remote() {
+  gcc -shared -fPIC -O2 -o "$1/libkernel32.so" stubs/kernel32/kernel32.c &&
+  stubs/vpn/start.sh --make-pki && cp stubs/vpn/pki/ca.crt "$1/config/"
 }
 
 # Lays the WMI stand-in and a launcher named RemoteOnOff beside RemoteOnOff.exe. The launcher is
@@ -50,8 +58,9 @@ case "${1:-test}" in
     build || { echo "0 passed, 1 failed"; exit 1; }
     t=tests/RemoteOnOff.Tests/bin/Debug/net48
     layout_onoff "$t"; rm -f "$t/shutdown.log"
+    layout_remote tests/Remote.Tests/bin/Debug/net48 || { echo "0 passed, 1 failed"; exit 1; }
     passed=0; failed=0
-    for dll in "$t/RemoteOnOff.Tests.dll"; do
+    for dll in "$t/RemoteOnOff.Tests.dll" tests/Remote.Tests/bin/Debug/net48/Remote.Tests.dll; do
       read -r total fail skip <<<"$(runner "$dll")"
       total=${total:-0}; fail=${fail:-1}
       [ "$total" -gt 0 ] || fail=1
@@ -65,5 +74,14 @@ case "${1:-test}" in
     dotnet build -v q -nologo src/App.vbproj && dotnet build -v q -nologo stubs/WbemScripting/WbemScripting.vbproj || exit 1
     layout_onoff src/bin/Debug/net48
     cd src/bin/Debug/net48 && exec ./RemoteOnOff RemoteOnOff.exe "${@:2}"
+    ;;
+  remote)
+    install; xvfb
+    r=src/Remote/bin/Debug/net48
+    dotnet build -v q -nologo src/Remote/Remote.csproj && layout_remote $r || exit 1
+    python3 stubs/server/server.py & server=$!
+    stubs/vpn/start.sh > $r/vpn-server.log 2>&1 & vpn=$!
+    trap 'kill $server $vpn 2>/dev/null' EXIT
+    (cd $r && mono Remote.exe "${@:2}")
     ;;
 esac

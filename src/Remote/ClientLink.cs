@@ -2,7 +2,6 @@ using System.Threading;
 using System.Net.Sockets;
 using System.Runtime.InteropServices;
 
-using DevExpress.XtraNavBar;
 
 using lormeRex;
 

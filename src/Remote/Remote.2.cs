@@ -475,7 +475,7 @@ namespace Remote
 
                 switch (retData.head.msgType)
                 {
-                    case (byte)MSG_TYPE_EN.MSG_ONLINE:  //登录回复;
+                    case (byte)MSG_TYPE_EN.MSG_PC_ONLINE:  //登录回复;
                         {
                             Client_OnlineResp(retData.errorCode, retData.data, retData.dataLen);
                             break;

@@ -16,13 +16,10 @@ using wyLog;
 using wyTcpClient;
 using wyOpenvpn;
 
-using DevExpress.XtraNavBar;
 using DevExpress.XtraEditors;
-using DevExpress.XtraEditors.Controls;
 using DevExpress.LookAndFeel;
 using DevExpress.UserSkins;
 using DevExpress.Skins;
-using DevExpress.XtraBars;
 
 namespace Remote
 {
@@ -35,7 +32,7 @@ namespace Remote
         public string ethip;
         public string coverip;
 
-        public GwState state;
+        public Remote.GwState state;
 
         public string vpnIp;       //net addr //接入网关的VPN网络地址
         public Socket vpnSocket;   //vpn connect socket;
@@ -43,7 +40,7 @@ namespace Remote
         public Vspc com485;
         public Vspc com232;
 
-        public GatewayInfo(uint gwId, string gwName, string gwSn, string gwEthip, GwState gwState, VspcRecvCallBack recvCb)
+        public GatewayInfo(uint gwId, string gwName, string gwSn, string gwEthip, Remote.GwState gwState, VspcRecvCallBack recvCb)
         {
             this.id = gwId;
             this.name = gwName;
@@ -56,8 +53,8 @@ namespace Remote
             this.vpnIp = "";
             this.vpnSocket = null;
 
-            com485 = new Vspc(recvCb, gwSn, (int)InterfaceType.IF_RS485);   
-            com232 = new Vspc(recvCb, gwSn, (int)InterfaceType.IF_RS232); 
+            com485 = new Vspc(recvCb, gwSn, (int)wyVspc.InterfaceType.IF_RS485);   
+            com232 = new Vspc(recvCb, gwSn, (int)wyVspc.InterfaceType.IF_RS232); 
         }//end public GatewayInfo(...)
 
     }//end class GatewayInfo

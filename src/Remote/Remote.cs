@@ -209,6 +209,7 @@ namespace Remote
         public Remote(string[] args)
         {
             InitializeComponent();
+            CreateHandle(); //工作线程从一开始就通过BeginInvoke写日志
 
             if (args.Length > 0 && args[0].Equals("install"))
             {

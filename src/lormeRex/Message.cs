@@ -1,6 +1,6 @@
 using System;
 using System.Text;
-using taldeRen;
+using wyCommon;
 
 namespace lormeRex
 {
