@@ -47,7 +47,7 @@ layout_onoff() {
 
 runner() {
   local out
-  out=$(mono "$(dotnet nuget locals global-packages -l | sed "s/^[^:]*: //")/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" "$1" -parallel none -noshadow 2>&1)
+  out=$(mono --debug "$(dotnet nuget locals global-packages -l | sed "s/^[^:]*: //")/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe" "$1" -parallel none -noshadow 2>&1)
   echo "$out" | grep -v '^\s*$' | tail -40 >&2
   echo "$out" | sed -n 's/.*Total: \([0-9]*\), Errors: [0-9]*, Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3/p' | tail -1
 }

@@ -89,6 +89,10 @@ namespace Remote
             {
                 Log_AppendLog("VPN服务端异常--A01");
             }
+            catch (ObjectDisposedException)
+            {
+                //Vpn_StopServer关闭了侦听（Mono下Accept抛出此异常）
+            }
         }
 
         //发送;

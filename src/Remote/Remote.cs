@@ -529,7 +529,8 @@ namespace Remote
 
         public void Notify_Show(object sender, EventArgs e)
         {
-            if (this.WindowState == FormWindowState.Minimized)
+            //Mono下隐藏的窗口报告为Normal，所以也看是否隐藏
+            if (this.WindowState == FormWindowState.Minimized || !this.Visible)
             {
                 notifyIcon1.Visible = false;
                 this.Show();
