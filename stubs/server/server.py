@@ -14,7 +14,7 @@ with its SN; it answers keep-alives, appends each data message it receives to ga
 
 Options: --port, --data-port, --vpn-addr (the VPN server's address that MSG_GET_VPN_ADDR answers),
 --silent-after N (stop answering after N seconds, to try the client's timeout), --verify FILE
-(the VPN server stand-in's password check).
+(the VPN server stand-in's password check), --mute SN... (gateways that never come online).
 """
 import argparse, hashlib, os, socket, struct, threading, time
 
@@ -70,9 +70,11 @@ def log_data(sn, kind, data):
 
 
 def gateway(sn, pc_ip):
-    """One gateway: connects to the PC's VPN address and serves it until the link closes."""
+    """One gateway: connects to the PC's VPN address and serves it until the link closes. Its
+    own VPN address is 127.0.8.(100 + its id), a loopback address of its own."""
+    gid = next((int(r[1]) for r in read_table("gateways.txt") if len(r) == 6 and r[3] == sn), 0)
     try:
-        s = socket.create_connection((pc_ip, GATEWAY_PORT), timeout=5)
+        s = socket.create_connection((pc_ip, GATEWAY_PORT), timeout=5, source_address=("127.0.8.%d" % (100 + gid), 0))
     except OSError:
         return
     s.settimeout(None)
@@ -161,7 +163,8 @@ def client(c, args):
             elif t == CONNECT_VPN:
                 sn, _, pc_ip = (cstr(x) for x in struct.unpack_from("<26s16s16s", buf, 4))
                 c.sendall(reply(t, OK))
-                threading.Thread(target=gateway, args=(sn, pc_ip), daemon=True).start()
+                if sn not in args.mute:
+                    threading.Thread(target=gateway, args=(sn, pc_ip), daemon=True).start()
             elif t == DISCONNECT_VPN:
                 sn = cstr(struct.unpack_from("<26s", buf, 4)[0])
                 with lock:
@@ -184,6 +187,7 @@ def main():
     p.add_argument("--data-port", type=int, default=60929)
     p.add_argument("--vpn-addr", default="127.0.0.1")
     p.add_argument("--silent-after", type=float)
+    p.add_argument("--mute", nargs="*", default=[], help="gateways (SN) that never come online")
     p.add_argument("--dir", default=HERE)
     p.add_argument("--verify", help="openvpn's via-file: exit 0 when its account and password fit")
     args = p.parse_args()

@@ -118,12 +118,6 @@ public static class Harness
         Assert.True(WaitFor(() => Log(r).Contains(text), ms), "log lacks: " + text + "\n" + Log(r));
     }
 
-    // Presses keys in the dialog that opens next (xdotool, after a while on another thread).
-    public static void KeysLater(string keys)
-    {
-        new Thread(() => { Thread.Sleep(1500); Process.Start("xdotool", "key " + keys).WaitForExit(); }) { IsBackground = true }.Start();
-    }
-
     public static bool Listening(int port)
     {
         try { using (var c = new System.Net.Sockets.TcpClient("127.0.0.1", port)) return true; }
@@ -133,6 +127,31 @@ public static class Harness
     public static DataTable Gateways(Remote.Remote r)
     {
         return r.mGwDataTable;
+    }
+}
+
+// Answers each message box that opens on this thread and keeps its text.
+public class Dialogs : IDisposable
+{
+    public readonly List<string> Texts = new List<string>();
+    readonly System.Windows.Forms.Timer mTimer = new System.Windows.Forms.Timer { Interval = 200 };
+
+    public Dialogs(DialogResult answer)
+    {
+        mTimer.Tick += (s, e) =>
+        {
+            foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+            {
+                Texts.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
+                box.DialogResult = answer;
+            }
+        };
+        mTimer.Start();
+    }
+
+    public void Dispose()
+    {
+        mTimer.Dispose();
     }
 }
 

@@ -148,8 +148,11 @@ public class RemoteAppTests
             }
             else
             {
-                Harness.KeysLater("Return");
-                Harness.Find<Button>(r, "btn_exit").PerformClick();
+                using (var dialogs = new Dialogs(DialogResult.Yes))
+                {
+                    Harness.Find<Button>(r, "btn_exit").PerformClick();
+                    Assert.Equal(new[] { "确定退出吗？" }, dialogs.Texts);
+                }
             }
             Assert.True(r.IsDisposed);
             Assert.False(Harness.Listening(60944));
