@@ -17,6 +17,11 @@ install() {
   fi
 }
 
+# The update address's host name points at this machine, where a run serves the updates.
+hosts() {
+  grep -q " updates.example" /etc/hosts 2>/dev/null || echo "127.0.0.1 updates.example" >> /etc/hosts
+}
+
 xvfb() {
   xdpyinfo -display "$DISPLAY" >/dev/null 2>&1 || xdotool getmouselocation >/dev/null 2>&1 || {
     Xvfb "$DISPLAY" -screen 0 1280x1024x24 >/dev/null 2>&1 &
@@ -30,9 +35,12 @@ build() {
   dotnet build -v q -nologo tests/Remote.Tests/Remote.Tests.csproj
 }
 
-# Lays what Remote needs from stubs/ beside Remote.exe: the INI calls of kernel32, and the VPN
-# server stand-in's CA certificate for the client configuration.
+# Lays what Remote needs from stubs/ beside Remote.exe: the INI calls of kernel32, the host
+# programs it starts, and the VPN server stand-in's CA certificate for the client configuration.
 layout_remote() {
+  for f in upgrade.exe openvpn-2.3.6-x64.exe openvpn-2.3.6-x86.exe virtual-serial-port-control.msi; do
+    cp stubs/host/record-run "$1/$f"
+  done
   gcc -shared -fPIC -O2 -o "$1/libkernel32.so" stubs/kernel32/kernel32.c &&
   stubs/vpn/start.sh --make-pki && cp stubs/vpn/pki/ca.crt "$1/config/"
 }
@@ -54,7 +62,7 @@ runner() {
 
 case "${1:-test}" in
   test)
-    install; xvfb
+    install; xvfb; hosts
     build || { echo "0 passed, 1 failed"; exit 1; }
     t=tests/RemoteOnOff.Tests/bin/Debug/net48
     layout_onoff "$t"; rm -f "$t/shutdown.log"

@@ -217,8 +217,13 @@ namespace Remote
 
             if (thisProc == null)
             {
-                // Run your application normally  
-                Application.Run(new Remote(args));
+                // Run your application normally; the form is already disposed when its constructor
+                // ended the program (install, no administrator, no serial port driver).
+                Remote mainForm = new Remote(args);
+                if (!mainForm.IsDisposed)
+                {
+                    Application.Run(mainForm);
+                }
             }
             else
             {

@@ -15,10 +15,11 @@ namespace VspcDriver
         public const int PortBase = 40000;
         private static readonly Dictionary<string, Port> mPorts = new Dictionary<string, Port>();
 
-        // The driver's handle; zero when the driver is not there.
+        // The driver's handle; zero when the driver is not there, which a run can have by setting
+        // VSPC_DRIVER_ABSENT.
         public static IntPtr Open()
         {
-            return new IntPtr(1);
+            return Environment.GetEnvironmentVariable("VSPC_DRIVER_ABSENT") == null ? new IntPtr(1) : IntPtr.Zero;
         }
 
         public static bool CreatePort(IntPtr ctrl, string name, Action<byte[], int> onWrite)
