@@ -87,6 +87,7 @@ case "${1:-test}" in
     install; xvfb
     r=src/Remote/bin/Debug/net48
     dotnet build -v q -nologo src/Remote/Remote.csproj && layout_remote $r || exit 1
+    export PATH="$ROOT/stubs/route:$PATH"
     python3 stubs/server/server.py & server=$!
     stubs/vpn/start.sh > $r/vpn-server.log 2>&1 & vpn=$!
     trap 'kill $server $vpn 2>/dev/null' EXIT

@@ -8,24 +8,33 @@ namespace wyLog
     public class Log : IDisposable
     {
         private readonly object mLock = new object();
-        private LogType mLogType = LogType.Daily;
+        private bool mClosed = false;
 
         public void Write(string msg, MsgType type)
         {
             lock (mLock)
             {
+                if (mClosed)
+                {
+                    return;
+                }
                 File.AppendAllText(Log_FileName(), msg, Encoding.UTF8);
             }
         }
 
+        //每天一个文件（LogType.Daily）
         private string Log_FileName()
         {
-            string name = DateTime.Now.ToString(mLogType == LogType.Daily ? "yyyy-MM-dd" : "yyyy-MM");
-            return Path.Combine(Environment.CurrentDirectory, name + ".log");
+            return Path.Combine(Environment.CurrentDirectory, DateTime.Now.ToString("yyyy-MM-dd") + ".log");
         }
 
+        //关闭后不再写入
         public void Dispose()
         {
+            lock (mLock)
+            {
+                mClosed = true;
+            }
         }
     }
 }
