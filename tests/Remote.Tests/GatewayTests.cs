@@ -109,6 +109,11 @@ public class GatewayTests
                     p232.Send(Encoding.ASCII.GetBytes("hi"));
                     Assert.True(GatewayGot(server, "SN0001 232 6869"));
                     Assert.False(GatewayGot(server, "SN0001 232 05"));
+                    // Nothing goes to or comes from a gateway that is not in the list.
+                    Assert.True(r.Gateway_VspcRecvCb("SN9999", 0, new byte[] { 1 }, 1));
+                    r.Gateway_Send2Com("SN9999", Remote.InterfaceType.IF_RS485, new byte[] { 0x41 }, 1);
+                    GatewaySends("SN0001 485 42");
+                    Assert.Equal("B", Read(p485));
                 }
 
                 Click(r, 0);
