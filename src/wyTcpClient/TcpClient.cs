@@ -17,11 +17,6 @@ namespace wyTcpClient
             mRwTimeout = rwTimeout;
         }
 
-        public ClientState State
-        {
-            get { return mState; }
-        }
-
         public bool TcpConnect(string host, int port)
         {
             TcpClose();
