@@ -10,7 +10,7 @@ request, so that a run can change them.
 Gateways: on MSG_CONNECT_VPN the named gateway connects to pcVpnIp:60944 and sends MSG_GW_ONLINE
 with its SN; it answers keep-alives, appends each data message it receives to gateway-data.log
 ("SN 485|232 hex") in --dir, and closes its link on MSG_DISCONNECT_VPN. A run gives it bytes to send on
-127.0.0.1:60929, a line "SN 485|232 hex" each.
+127.0.0.1:60929, a line "SN 485|232 hex" each; a line "SN drop" has it drop its link.
 
 Options: --port, --data-port, --vpn-addr (the VPN server's address that MSG_GET_VPN_ADDR answers),
 --silent-after N (stop answering after N seconds, to try the client's timeout), --verify FILE
@@ -119,14 +119,21 @@ def send_to_pc(sn, kind, data):
 
 
 def data_port(port):
-    """127.0.0.1:port takes lines "SN 485|232 hex" and has that gateway send the bytes."""
+    """127.0.0.1:port takes lines "SN 485|232 hex" and has that gateway send the bytes, or
+    "SN drop" and has it drop its link."""
     srv = socket.create_server(("127.0.0.1", port))
     while True:
         c, _ = srv.accept()
         with c, c.makefile("r") as f:
             for line in f:
                 parts = line.split()
-                if len(parts) == 3:
+                if parts[1:] == ["drop"]:                           # the gateway drops its link
+                    with lock:
+                        s = gateways_online.pop(parts[0], None)
+                    if s:
+                        s.shutdown(socket.SHUT_RDWR)
+                    c.sendall(b"OK\n" if s else b"OFFLINE\n")
+                elif len(parts) == 3:
                     ok = send_to_pc(parts[0], parts[1], bytes.fromhex(parts[2]))
                     c.sendall(b"OK\n" if ok else b"OFFLINE\n")
 

@@ -123,6 +123,14 @@ public class GatewayTests
                 Assert.Equal("192.168.10.0 255.255.255.0 10.0.0.254", File.ReadAllText(Table).Trim());
                 Assert.False(Harness.Listening(40001));
                 Assert.True(Harness.WaitFor(() => server.Count("demo 11") == 1, 5000));
+
+                // A gateway that drops by itself goes the same way.
+                Click(r, 0);
+                Harness.WaitLog(r, "网关【SN0001】上线：127.0.8.101", 5000);
+                GatewaySends("SN0001 drop");
+                Assert.True(Harness.WaitFor(() => Harness.Log(r).Split('\n').Count(l => l.Contains("网关SN0001下线")) == 2, 10000));
+                Assert.True(Harness.WaitFor(() => Cell(r, 0, "option") == "连接", 5000));
+                Assert.False(Harness.Listening(40001));
             }
             finally
             {
