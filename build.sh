@@ -70,9 +70,11 @@ case "${1:-test}" in
     passed=0; failed=0
     for dll in "$t/RemoteOnOff.Tests.dll" tests/Remote.Tests/bin/Debug/net48/Remote.Tests.dll; do
       read -r total fail skip <<<"$(runner "$dll")"
-      total=${total:-0}; fail=${fail:-1}
-      [ "$total" -gt 0 ] || fail=1
-      passed=$((passed + total - fail - ${skip:-0})); failed=$((failed + fail))
+      if [ "${total:-0}" -gt 0 ]; then
+        passed=$((passed + total - fail - skip)); failed=$((failed + fail))
+      else
+        failed=$((failed + 1))    # the runner gave no summary
+      fi
     done
     echo "$passed passed, $failed failed"
     [ "$failed" -eq 0 ]
