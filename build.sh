@@ -49,7 +49,8 @@ layout_remote() {
 # Mono itself under the program's name, so that a second start finds the first by its process name.
 layout_onoff() {
   cp stubs/WbemScripting/bin/Debug/net48/WbemScripting.dll stubs/WbemScripting/machines.txt "$1/"
-  cp "$(readlink -f "$(command -v mono)")" "$1/RemoteOnOff"
+  local m; m=$(readlink -f "$(command -v mono)")
+  cmp -s "$m" "$1/RemoteOnOff" || cp "$m" "$1/RemoteOnOff"    # not over a running first start
   sed -i 's#<value>255.255.255.255</value>#<value>127.0.0.1</value>#' "$1/RemoteOnOff.exe.config"
 }
 

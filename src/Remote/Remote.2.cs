@@ -47,7 +47,7 @@ namespace Remote
             Common cm = new Common();
             mServerAddr = server;
             mAccount = account;
-            mPassword = cm.COM_Md5(password);
+            mPassword = password.Equals(mPassword) ? password : cm.COM_Md5(password); //设置框预填的是保存的MD5，未改时原样保存
             Profile_WriteStringValue("USER_INFO", "Server", mServerAddr, mRunDir + "config\\userinfo.ini");
             Profile_WriteStringValue("USER_INFO", "Account", mAccount, mRunDir + "config\\userinfo.ini");
             Profile_WriteStringValue("USER_INFO", "Password", mPassword, mRunDir + "config\\userinfo.ini");

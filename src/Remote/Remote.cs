@@ -860,6 +860,7 @@ namespace Remote
             if (disposing && (components != null))
             {
                 components.Dispose();
+                notifyIcon1.Dispose(); //Mono的NotifyIcon(IContainer)不加入components；未释放的托盘图标在退出时由终结器线程移除，会卡死或崩溃
             }
             base.Dispose(disposing);
         }

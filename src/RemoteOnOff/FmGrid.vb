@@ -84,16 +84,24 @@ Public Class FmGrid
         If e.RowIndex < Me.DGV1.NewRowIndex And Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
             ' Removed through the binding source, so that the row leaves Dt1 and the file too.
             Me.Dt1BindingSource.RemoveAt(e.RowIndex)
+            DropBlankRows()
         End If
     End Sub
 
     Private Sub FmGrid_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Edits reach the file only here, on every close. The relative path resolves against the
         ' current working directory.
+        DropBlankRows()
         Ds1.WriteXml(mXMLpath)
     End Sub
 
     Private Sub FmGrid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        With Me.DGV1
+            .ReadOnly = True
+            .AllowUserToAddRows = False
+            .AllowUserToDeleteRows = False
+            .Columns("del").Visible = False
+        End With
         If File.Exists(mXMLpath) Then
             Try
                 Ds1.ReadXml(mXMLpath)
@@ -105,12 +113,6 @@ Public Class FmGrid
             End Try
         End If
 
-        With Me.DGV1
-            .ReadOnly = True
-            .AllowUserToAddRows = False
-            .AllowUserToDeleteRows = False
-            .Columns("del").Visible = False
-        End With
         ' The designer leaves this unchecked, so this fires CheckedChanged and shows passwords.
         CbPW.Checked = True
         BtEdit.Text = "編集"
@@ -134,9 +136,26 @@ Public Class FmGrid
                 .AllowUserToDeleteRows = False
                 .Columns("del").Visible = False
             End With
+            DropBlankRows()
             BtEdit.Text = "編集"
         End If
 
+    End Sub
+
+    ' Mono: a cell typed in the grid's new row is committed at once; left to the grid, its Tab or
+    ' Enter in that row ends in ArgumentOutOfRangeException.
+    Private Sub DGV1_CellEndEdit(sender As Object, e As DataGridViewCellEventArgs) Handles DGV1.CellEndEdit
+        Me.Dt1BindingSource.EndEdit()
+    End Sub
+
+    ' Mono: the grid adds an item for its new row as soon as that row is entered, and the item
+    ' reaches Dt1 blank when the current row changes; blank rows are dropped on 削除, 編集終了 and close.
+    Private Sub DropBlankRows()
+        Me.Dt1BindingSource.EndEdit()
+        For Each row As System.Data.DataRow In Ds1.Tables("Dt1").Select("Tx='' AND WS='' AND IP='' AND MAC='' AND [USER]='' AND PW=''")
+            row.Delete()
+        Next
+        Me.Dt1BindingSource.ResetBindings(False)
     End Sub
 
     Private Sub CbPW_CheckedChanged(sender As Object, e As EventArgs) Handles CbPW.CheckedChanged

@@ -27,6 +27,8 @@ Public Class FmOnOff
 
             ' The timeout is 100 ms. An empty or unresolvable host throws and is reported as
             ' False.
+            ' Mono: Send("") succeeds, so an empty host is reported as False here.
+            If IP = "" Then Return False
             reply = pingSender.Send(IP, 100)
             If reply.Status = System.Net.NetworkInformation.IPStatus.Success Then
                 Return True

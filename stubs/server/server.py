@@ -8,7 +8,9 @@ state") are read from accounts.txt and gateways.txt in --dir (default: beside th
 request, so that a run can change them.
 
 Gateways: on MSG_CONNECT_VPN the named gateway connects to pcVpnIp:60944 and sends MSG_GW_ONLINE
-with its SN; it answers keep-alives, appends each data message it receives to gateway-data.log
+with its SN; it keeps its link with MSG_KEEP_ALIVE every 10 s (as the PC does with this server;
+the PC drops a link that is silent for about 26 s), prints "SN keep-alive answered" for each of
+the PC's answers, answers the PC's keep-alives, appends each data message it receives to gateway-data.log
 ("SN 485|232 hex") in --dir, and closes its link on MSG_DISCONNECT_VPN. A run gives it bytes to send on
 127.0.0.1:60929, a line "SN 485|232 hex" each; a line "SN drop" has it drop its link.
 
@@ -23,6 +25,7 @@ HERE = os.path.dirname(os.path.abspath(__file__))  # --dir replaces it
  DISCONNECT_VPN, DATA_485, DATA_232) = 0, 2, 3, 4, 8, 9, 10, 11, 12, 13
 OK, ERROR, ERROR_ACCOUNT = 0, 1, 3
 GATEWAY_PORT = 60944
+GATEWAY_KEEPALIVE_INTERVAL = 10
 gateways_online = {}  # sn -> socket
 lock = threading.Lock()
 
@@ -81,6 +84,7 @@ def gateway(sn, pc_ip):
     with lock:
         gateways_online[sn] = s
     s.sendall(head(GW_ONLINE) + struct.pack("<8s26s34s16s", b"GW", sn.encode(), b"", b""))
+    threading.Thread(target=keep_alive, args=(sn, s), daemon=True).start()
     try:
         while True:
             buf = s.recv(4096)
@@ -90,6 +94,8 @@ def gateway(sn, pc_ip):
                 t = buf[3] & 0x7F
                 if buf[3] & 0x80:                                   # a reply of the PC's
                     n = 7 + struct.unpack_from("<H", buf, 5)[0] if len(buf) >= 7 else len(buf)
+                    if t == KEEP_ALIVE:
+                        print(sn, "keep-alive answered", flush=True)
                 elif t == KEEP_ALIVE:
                     s.sendall(reply(KEEP_ALIVE, OK))
                     n = 4
@@ -106,6 +112,19 @@ def gateway(sn, pc_ip):
         if gateways_online.get(sn) is s:
             del gateways_online[sn]
     s.close()
+
+
+def keep_alive(sn, s):
+    """The gateway's side of its link's keep-alive, until the link is gone."""
+    while True:
+        time.sleep(GATEWAY_KEEPALIVE_INTERVAL)
+        with lock:
+            if gateways_online.get(sn) is not s:
+                return
+            try:
+                s.sendall(head(KEEP_ALIVE))
+            except OSError:
+                return
 
 
 def send_to_pc(sn, kind, data):

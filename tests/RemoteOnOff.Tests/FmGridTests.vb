@@ -18,13 +18,37 @@ Public Class FmGridTests
         GetType(DataGridView).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dgv, {args})
     End Sub
 
+    ' Runs xdotool (a real mouse or keyboard) inside a message loop of this thread, which, unlike
+    ' DoEvents, hands Tab and Enter to the grid as the program's own loop does.
+    Private Shared Sub Xdo(ByVal args As String)
+        Dim p = Process.Start("xdotool", args)
+        Dim loopEnd As New ApplicationContext()
+        Dim timer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   If p.HasExited Then timer.Stop() : loopEnd.ExitThread()
+                               End Sub
+        timer.Start()
+        Application.Run(loopEnd)
+        timer.Dispose()
+    End Sub
+
+    Private Shared Sub ClickCell(ByVal dgv As DataGridView, ByVal col As String, ByVal row As Integer)
+        Dim r = dgv.GetCellDisplayRectangle(dgv.Columns(col).Index, row, False)
+        Dim p = dgv.PointToScreen(New Drawing.Point(r.X + r.Width \ 2, r.Y + r.Height \ 2))
+        Xdo("mousemove " & p.X & " " & p.Y & " click 1")
+    End Sub
+
     <Fact>
     Public Sub MachineListFillsMainWindowAndKeepsEdits()
         Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "grid-" & Guid.NewGuid().ToString("N"))).FullName
-        Dim seed As New Ds1()
-        seed.Tables("Dt1").Rows.Add("memo", "\\WS71", "127.0.0.1", "002264a48dd1", "admin", "secret")
-        seed.Tables("Dt1").Rows.Add("two", "\\WS72", "127.0.0.2", "002264a48dd2", "root", "pw2")
-        seed.WriteXml("GridData.xml")
+        ' The third row has no user and password, as the file has it when they were never set.
+        File.WriteAllText("GridData.xml", "<Ds1>" &
+            "<Dt1><Tx>memo</Tx><WS>\\WS71</WS><IP>127.0.0.1</IP><MAC>002264a48dd1</MAC><USER>admin</USER><PW>secret</PW></Dt1>" &
+            "<Dt1><Tx>two</Tx><WS>\\WS72</WS><IP>127.0.0.2</IP><MAC>002264a48dd2</MAC><USER>root</USER><PW>pw2</PW></Dt1>" &
+            "<Dt1><Tx>three</Tx><WS>\\WS73</WS><IP>127.0.0.3</IP><MAC>002264a48dd3</MAC></Dt1></Ds1>")
+        Dim errors As New List(Of Exception)
+        Dim onError As ThreadExceptionEventHandler = Sub(s, e) errors.Add(e.Exception)
+        AddHandler Application.ThreadException, onError
 
         Dim main As New FmOnOff()
         main.Show()
@@ -32,15 +56,21 @@ Public Class FmGridTests
         FmOnOffTests.Find(main, "BtDGV").PerformClick()
         Assert.Equal(1, Application.OpenForms.OfType(Of FmGrid)().Count())
         Dim dgv As DataGridView = FmOnOffTests.Find(Grid(), "DGV1")
-        Assert.Equal(2, dgv.Rows.Count)
+        Assert.Equal(3, dgv.Rows.Count)
 
-        ' View mode: a click on a row fills the main window.
-        Raise(dgv, "OnCellClick", "colIP", 1)
+        ' View mode: a click on a row fills the main window; a row without user and password too.
+        ClickCell(dgv, "colIP", 1)
         Assert.Equal("\\WS72", FmOnOffTests.Find(main, "TbWs").Text)
         Assert.Equal("127.0.0.2", FmOnOffTests.Find(main, "TbIP").Text)
         Assert.Equal("002264a48dd2", FmOnOffTests.Find(main, "TbMac").Text)
         Assert.Equal("root", FmOnOffTests.Find(main, "TbUser").Text)
         Assert.Equal("pw2", FmOnOffTests.Find(main, "TbPw").Text)
+        ClickCell(dgv, "colWS", 2)
+        Assert.Equal("\\WS73", FmOnOffTests.Find(main, "TbWs").Text)
+        Assert.Equal("", FmOnOffTests.Find(main, "TbUser").Text)
+        Assert.Equal("", FmOnOffTests.Find(main, "TbPw").Text)
+        ClickCell(dgv, "colTx", 0)
+        Assert.Equal(3, dgv.Rows.Count)
 
         ' The checkbox hides the password column.
         Dim cb As CheckBox = FmOnOffTests.Find(Grid(), "CbPW")
@@ -49,29 +79,40 @@ Public Class FmGridTests
         cb.Checked = True
         Assert.True(dgv.Columns("colPW").Visible)
 
-        ' Edit mode: rows can be added and removed, then back to view mode.
+        ' Edit mode: a row is added through the new row with the keyboard, one is removed.
         Dim bt As Button = FmOnOffTests.Find(Grid(), "BtEdit")
         Raise(dgv, "OnCellContentClick", "del", 0)
-        Assert.Equal(2, dgv.Rows.Count)
+        Assert.Equal(3, dgv.Rows.Count)
         bt.PerformClick()
         Assert.Equal("編集終了", bt.Text)
-        Assert.True(dgv.AllowUserToAddRows)
         Assert.True(dgv.Columns("del").Visible)
-        Raise(dgv, "OnCellContentClick", "del", 0)
-        Assert.Equal(2, dgv.Rows.Count)
-        Assert.Equal("\\WS72", dgv.Rows(0).Cells("colWS").Value)
+        Assert.Equal(4, dgv.Rows.Count)
+        ClickCell(dgv, "colTx", 3)
+        Xdo("type --delay 50 new")
+        Xdo("key Tab type --delay 50 WS74")
+        Xdo("key Tab type --delay 50 127.0.0.4")
+        Xdo("key Tab type --delay 50 002264a48dd4")
+        Xdo("key Tab type --delay 50 user4")
+        Xdo("key Tab type --delay 50 pw4")
+        Xdo("key Return")
+        Assert.Empty(errors)
+        ClickCell(dgv, "del", 0)
         bt.PerformClick()
         Assert.Equal("編集", bt.Text)
         Assert.True(dgv.ReadOnly)
 
-        ' Closing the main window closes the grid, which writes the file.
+        ' Closing the main window closes the grid, which writes the file with the rows shown.
+        Dim shown = dgv.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells("colTx").Value & "|" & r.Cells("colWS").Value & "|" & r.Cells("colPW").Value).ToArray()
         main.Close()
         Application.DoEvents()
+        RemoveHandler Application.ThreadException, onError
+        Assert.Empty(errors)
         Assert.Null(Grid())
         Dim saved As New Ds1()
         saved.ReadXml("GridData.xml")
-        Assert.Equal(1, saved.Tables("Dt1").Rows.Count)
-        Assert.Equal("\\WS72", saved.Tables("Dt1").Rows(0)("WS"))
+        Dim savedRows = saved.Tables("Dt1").Rows.Cast(Of Data.DataRow)().Select(Function(r) r("Tx") & "|" & r("WS") & "|" & r("PW")).ToArray()
+        Assert.Equal({"two|\\WS72|pw2", "three|\\WS73|", "new|WS74|pw4"}, savedRows)
+        Assert.Equal(shown, savedRows)
     End Sub
 
     <Fact>

@@ -78,6 +78,9 @@ Public Class FmOnOffTests
         Find(Form, "TbIP").Text = "no-such-host.invalid"
         GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Find(Form, "TbIP"), {New KeyPressEventArgs(ChrW(13))})
         Assert.EndsWith("Ping no-such-host.invalid: Time Out" & vbCrLf, Result())
+        Find(Form, "TbIP").Text = ""
+        Find(Form, "BtPing").PerformClick()
+        Assert.EndsWith("Ping : Time Out" & vbCrLf, Result())
     End Sub
 
     <Fact>
