@@ -96,6 +96,12 @@ public class GatewayTests
                 Assert.Equal("断开", Cell(r, 0, "option"));
                 Assert.Equal("192.168.10.0 255.255.255.0 127.0.8.101", File.ReadAllText(Table).Trim());
 
+                // Idle past the PC's read timeout (13 × 2 s), the link lives on the gateway's keep-alives.
+                Harness.Pump(30000);
+                Assert.DoesNotContain("网关SN0001下线", Harness.Log(r));
+                Assert.Equal("已连接", Cell(r, 0, "stateShow"));
+                Assert.True(server.Count("SN0001 keep-alive answered") >= 2);
+
                 using (Socket p485 = Port(1), p232 = Port(2))
                 {
                     GatewaySends("SN0001 485 414243");

@@ -1,6 +1,8 @@
 using System;
+using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Text;
 using System.Windows.Forms;
 using Xunit;
 
@@ -72,6 +74,31 @@ public class RemoteAppTests
         }
     }
 
+    // 设置 as a user fills it: the boxes given (not null) are typed over, then OK.
+    static void Settings(Remote.Remote r, string server, string account, string password)
+    {
+        var timer = new Timer { Interval = 300 };
+        timer.Tick += (s, e) =>
+        {
+            var dlg = Application.OpenForms.OfType<Remote.Setting>().FirstOrDefault();
+            if (dlg == null) return;
+            timer.Stop();
+            string[] typed = { server, account, password };
+            for (int i = 0; i < 3; i++)
+            {
+                if (typed[i] != null) dlg.Controls.Find("txt_" + i, true)[0].Text = typed[i];
+            }
+            ((Button)dlg.Controls.Find("btn_ok", true)[0]).PerformClick();
+        };
+        timer.Start();
+        Harness.Find<Button>(r, "btn_setting").PerformClick();
+    }
+
+    static string UserInfo()
+    {
+        return File.ReadAllText(Path.Combine(Harness.Dir, "config", "userinfo.ini"));
+    }
+
     [Fact]
     public void ChangedSettingsLogInAgain()
     {
@@ -82,21 +109,15 @@ public class RemoteAppTests
             try
             {
                 Harness.WaitLog(r, "登录成功。");
-                var timer = new Timer { Interval = 300 };
-                timer.Tick += (s, e) =>
-                {
-                    var dlg = Application.OpenForms.OfType<Remote.Setting>().FirstOrDefault();
-                    if (dlg == null) return;
-                    timer.Stop();
-                    dlg.Controls.Find("txt_1", true)[0].Text = "other";
-                    dlg.Controls.Find("txt_2", true)[0].Text = "word";
-                    ((Button)dlg.Controls.Find("btn_ok", true)[0]).PerformClick();
-                };
-                timer.Start();
-                Harness.Find<Button>(r, "btn_setting").PerformClick();
-                Harness.WaitLog(r, "与服务器连接断开。--D01");
+                // Only the server changed: the kept password stays as it is.
+                Settings(r, "localhost", null, null);
+                Harness.WaitLog(r, "正在连接 [localhost] ...");
+                Assert.Contains("Password=" + Harness.Md5("pass"), UserInfo());
+                Assert.True(Harness.WaitFor(() => Harness.Log(r).Split('\n').Count(l => l.Contains("登录成功。")) == 2, 10000));
+
+                Settings(r, null, "other", "word");
                 Harness.WaitLog(r, "正在登录[other]...");
-                Assert.Contains("Password=" + Harness.Md5("word"), File.ReadAllText(Path.Combine(Harness.Dir, "config", "userinfo.ini")));
+                Assert.Contains("Password=" + Harness.Md5("word"), UserInfo());
                 Assert.True(Harness.WaitFor(() => server.Count("other 4") > 0 || server.Count("other 8") > 0, 10000));
             }
             finally
@@ -158,6 +179,35 @@ public class RemoteAppTests
             Assert.False(Harness.Listening(60944));
             Assert.EndsWith("--------系统退出--------\r\n", File.ReadAllText(Harness.LogFile()));
             Assert.True(Harness.WaitFor(() => server.Count("demo 3") == 1, 5000));
+        }
+    }
+
+    // 退出 → Yes in Remote started as a process of its own, as the README's start does: the
+    // process ends, and its openvpn with it.
+    [Fact]
+    public void ExitEndsTheProcess()
+    {
+        Harness.SaveUser("127.0.0.1", "demo", "pass");
+        using (var server = new Server())
+        {
+            long start = File.Exists(Harness.LogFile()) ? new FileInfo(Harness.LogFile()).Length : 0;
+            Func<string> log = () => Encoding.UTF8.GetString(File.ReadAllBytes(Harness.LogFile()).Skip((int)start).ToArray());
+            var p = Process.Start(new ProcessStartInfo("mono", "Remote.exe") { UseShellExecute = false, WorkingDirectory = Harness.Dir });
+            try
+            {
+                Assert.True(Harness.WaitFor(() => log().Contains("正在连接VPN..."), 20000));
+                Process.Start("xdotool", "search --sync --onlyvisible --name V1\\.2$ mousemove --window %1 236 40 click 1 sleep 1 key Return").WaitForExit();
+                Assert.True(p.WaitForExit(10000), "Remote still runs after 退出");
+                Assert.Equal(0, p.ExitCode);
+                Assert.EndsWith("--------系统退出--------\r\n", log());
+                var openvpn = Process.Start("pgrep", "-f config/client.ovpn");
+                openvpn.WaitForExit();
+                Assert.Equal(1, openvpn.ExitCode);
+            }
+            finally
+            {
+                if (!p.HasExited) p.Kill();
+            }
         }
     }
 }
