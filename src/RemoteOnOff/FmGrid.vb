@@ -96,6 +96,7 @@ Public Class FmGrid
     End Sub
 
     Private Sub FmGrid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Mono: before ReadXml, which keeps the grid's new-row item from reaching Dt1 as a blank row.
         With Me.DGV1
             .ReadOnly = True
             .AllowUserToAddRows = False
