@@ -119,11 +119,11 @@ Public Class FmGridTests
     Public Sub SecondStartAsksToEndTheFirst()
         Dim first = Start()
         Dim second = Start()
-        XdoKey("Tab Return")    ' No: the new one closes.
+        Xdo("key Tab Return")    ' No: the new one closes.
         Assert.True(second.WaitForExit(10000))
         Assert.False(first.HasExited)
         second = Start()
-        XdoKey("Return")        ' Yes: the first one is ended.
+        Xdo("key Return")        ' Yes: the first one is ended.
         Assert.True(first.WaitForExit(10000))
         Assert.False(second.HasExited)
         second.Kill()
@@ -135,8 +135,4 @@ Public Class FmGridTests
         Thread.Sleep(6000)
         Return p
     End Function
-
-    Private Shared Sub XdoKey(ByVal keys As String)
-        Process.Start("xdotool", "key " & keys).WaitForExit()
-    End Sub
 End Class
