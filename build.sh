@@ -17,9 +17,11 @@ install() {
   fi
 }
 
-# The update address's host name points at this machine, where a run serves the updates.
+# The update address's host name points at this machine, where a run serves the updates over
+# HTTPS (stubs/updates), with a certificate that Mono trusts.
 hosts() {
   grep -q " updates.example" /etc/hosts 2>/dev/null || echo "127.0.0.1 updates.example" >> /etc/hosts
+  stubs/updates/start.sh --make-pki
 }
 
 xvfb() {
@@ -87,7 +89,7 @@ case "${1:-test}" in
     cd src/bin/Debug/net48 && exec ./RemoteOnOff RemoteOnOff.exe "${@:2}"
     ;;
   remote)
-    install; xvfb
+    install; xvfb; hosts
     r=src/Remote/bin/Debug/net48
     dotnet build -v q -nologo src/Remote/Remote.csproj && layout_remote $r || exit 1
     export PATH="$ROOT/stubs/route:$PATH"

@@ -27,6 +27,7 @@ namespace Remote
         private ClientState mClientState;
         private ClientWorkState mWorkState;
         private ClientEvent mClientEvent;
+        private readonly object mEventLock = new object(); //界面线程和工作线程都改事件
 
         private int mLastCommunicate; //最后一次通信时间
         private int mLastConnect; //最后一次连接时间
@@ -99,12 +100,18 @@ namespace Remote
 
         public void Client_AddEvent(ClientEvent evt)
         {
-            mClientEvent |= evt;
+            lock (mEventLock)
+            {
+                mClientEvent |= evt;
+            }
         }
 
         public void Client_RemoveEvent(ClientEvent evt)
         {
-            mClientEvent ^= evt;
+            lock (mEventLock)
+            {
+                mClientEvent &= ~evt;
+            }
         }
 
         public bool Client_CheckEvent(ClientEvent evt)
@@ -175,6 +182,7 @@ namespace Remote
                 {
                     Log_StripStatus("已连接到[" + mServerAddr + "]");
                     this.mClientState = ClientState.Connected;
+                    this.mNetInfo.recvLen = 0; //丢弃上一连接未处理完的数据
 
                     //重置上线时间，立刻发起上线请求;
                     this.mLastOnline = 0;
@@ -464,41 +472,50 @@ namespace Remote
                 return;
             }
 
-            /* 开始接收数据 */
-            mNetInfo.recvLen = mTcpClient.TcpRecv(this.mNetInfo.recvBuf, 0, recvBytes);
-            if (mNetInfo.recvLen > 0)
+            /* 开始接收数据，接在上次未处理完的数据之后 */
+            int recvLen = mTcpClient.TcpRecv(this.mNetInfo.recvBuf, this.mNetInfo.recvLen, Math.Min(recvBytes, this.mNetInfo.recvBuf.Length - this.mNetInfo.recvLen));
+            if (recvLen > 0)
             {
+                this.mNetInfo.recvLen += recvLen;
                 this.mLastCommunicate = System.Environment.TickCount; //更新长连接时间;
 
                 Message response = new Message();
-                MSG_RESP_ST retData = response.Msg_GetResp(mNetInfo.recvBuf, this.mNetInfo.recvLen);
-
-                switch (retData.head.msgType)
+                //TCP是字节流：逐条处理完整的回复（头4 + errorCode 1 + dataLen 2 + 数据，最长为MSG_RESP_ST的长度），不完整的留到下次接收
+                int respLen = 0;
+                while (this.mNetInfo.recvLen >= 7 && this.mNetInfo.recvLen >= (respLen = Math.Min(7 + BitConverter.ToUInt16(this.mNetInfo.recvBuf, 5), Marshal.SizeOf(typeof(MSG_RESP_ST)))))
                 {
-                    case (byte)MSG_TYPE_EN.MSG_PC_ONLINE:  //登录回复;
-                        {
-                            Client_OnlineResp(retData.errorCode, retData.data, retData.dataLen);
-                            break;
-                        }
-                    case (byte)MSG_TYPE_EN.MSG_KEEP_ALIVE:   //心跳回复;
-                        {
-                            Client_KeepAliveResp(retData.errorCode, retData.data, retData.dataLen);
-                            break;
-                        }
-                    case (byte)MSG_TYPE_EN.MSG_UPDATE_GATEWAY:   //设备列表回复;
-                        {
-                            Client_UpdateGatewayResp(retData.errorCode, retData.data, retData.dataLen);
-                            break;
-                        }
-                    case (byte)MSG_TYPE_EN.MSG_GET_VPN_ADDR:   //获取VPN服务器地址回复;
-                        {
-                            Client_GetVpnServerResp(retData.errorCode, retData.data, retData.dataLen);
-                            break;
-                        }
-                    default:
-                        {
-                            break;
-                        }
+                    MSG_RESP_ST retData = response.Msg_GetResp(mNetInfo.recvBuf, respLen);
+
+                    switch (retData.head.msgType)
+                    {
+                        case (byte)MSG_TYPE_EN.MSG_PC_ONLINE:  //登录回复;
+                            {
+                                Client_OnlineResp(retData.errorCode, retData.data, retData.dataLen);
+                                break;
+                            }
+                        case (byte)MSG_TYPE_EN.MSG_KEEP_ALIVE:   //心跳回复;
+                            {
+                                Client_KeepAliveResp(retData.errorCode, retData.data, retData.dataLen);
+                                break;
+                            }
+                        case (byte)MSG_TYPE_EN.MSG_UPDATE_GATEWAY:   //设备列表回复;
+                            {
+                                Client_UpdateGatewayResp(retData.errorCode, retData.data, retData.dataLen);
+                                break;
+                            }
+                        case (byte)MSG_TYPE_EN.MSG_GET_VPN_ADDR:   //获取VPN服务器地址回复;
+                            {
+                                Client_GetVpnServerResp(retData.errorCode, retData.data, retData.dataLen);
+                                break;
+                            }
+                        default:
+                            {
+                                break;
+                            }
+                    }
+
+                    this.mNetInfo.recvLen -= respLen;
+                    Array.Copy(this.mNetInfo.recvBuf, respLen, this.mNetInfo.recvBuf, 0, this.mNetInfo.recvLen);
                 }
 
                 this.mWorkState = ClientWorkState.Recved;

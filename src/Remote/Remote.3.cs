@@ -47,6 +47,7 @@ namespace Remote
             catch (SocketException se)
             {
                 Log_AppendLog("启动VPN服务器失败：" + se.Message);
+                mListenSocket.Close();
                 return false;
             }
             //启动一个监听线程;
@@ -77,12 +78,16 @@ namespace Remote
                     tmpSocket.SetSocketOption(SocketOptionLevel.Tcp, SocketOptionName.Debug, true);
                     tmpSocket.SendTimeout = 2000;
                     tmpSocket.ReceiveTimeout = 2000;
-                    mClientSocket.Add(tmpSocket.RemoteEndPoint.ToString(), tmpSocket);
                     Log_AppendLog("新网关接入：" + tmpSocket.RemoteEndPoint.ToString());
                     Thread tmpThread = new Thread(Vpn_ClientThread);
                     tmpThread.IsBackground = true;
+                    //网关线程下线时会移除自己的项，先加入再启动线程
+                    lock (mClientSocket)
+                    {
+                        mClientSocket.Add(tmpSocket.RemoteEndPoint.ToString(), tmpSocket);
+                        mClientRecvThread.Add(tmpSocket.RemoteEndPoint.ToString(), tmpThread);
+                    }
                     tmpThread.Start((object)tmpSocket);
-                    mClientRecvThread.Add(tmpSocket.RemoteEndPoint.ToString(), tmpThread);
                 }
             }
             catch (SocketException)
@@ -95,8 +100,8 @@ namespace Remote
             }
         }
 
-        //发送;
-        public void Vpn_SendData(Socket sock, byte[] data, int len)
+        //发送，失败返回false;
+        public bool Vpn_SendData(Socket sock, byte[] data, int len)
         {
             //发送请求;
             try
@@ -105,7 +110,9 @@ namespace Remote
             }
             catch (SocketException)
             {
+                return false;
             }
+            return true;
         }
 
         public bool Vpn_Send2Net(Socket sock, MSG_TYPE_EN msgType, byte[] data, int dataLen)
@@ -114,8 +121,7 @@ namespace Remote
             byte[] body = new byte[4096];
             int bodyLen = 0;
             bodyLen = message.Msg_BuildDataReq(body, msgType, 0, 0, data, (ushort)dataLen);
-            Vpn_SendData(sock, body, bodyLen);
-            return true;
+            return Vpn_SendData(sock, body, bodyLen);
         }
 
         //负责接收并处理某一网关的信息;
@@ -128,6 +134,9 @@ namespace Remote
             byte[] sendBuf = new byte[4096];
             int sendLen = 0;
             int temp = 0;
+            int keepLen = 0; //上次接收留下的不完整报文长度，在recvBuf开头
+            int msgStart = 0;
+            int msgLen = 0;
             string gwSn = "";
             string gwVpnIp = "";
             lormeRex.Message message = new lormeRex.Message();
@@ -140,7 +149,7 @@ namespace Remote
                 //接收网关数据;
                 try
                 {
-                    recvLen = sock.Receive(recvBuf, 0, recvBuf.Length, SocketFlags.None);
+                    recvLen = sock.Receive(recvBuf, keepLen, recvBuf.Length - keepLen, SocketFlags.None);
 
                     if (recvLen < 0)
                     {
@@ -152,11 +161,12 @@ namespace Remote
                         Log_AppendLog("未收到数据：" + gwSn, false);
                         break;
                     }
-                    else if (recvLen < recvBuf.Length)
+                    else if (keepLen + recvLen < recvBuf.Length)
                     {
-                        recvBuf[recvLen] = 0;
+                        recvBuf[keepLen + recvLen] = 0;
                         temp = 0;
                     }
+                    recvLen += keepLen;
                 }
                 catch (SocketException se)
                 {
@@ -175,57 +185,87 @@ namespace Remote
                     break;
                 }
 
-                sendLen = 0;
-                //如果有数据，那么开始处理数据;
-                MSG_HEAD_ST head = (MSG_HEAD_ST)mCommObj.COM_BytesToStruct(recvBuf, 0, recvLen, typeof(MSG_HEAD_ST));
-                switch (head.msgType)
+                //TCP是字节流：逐条处理完整的报文，不完整的留到下次接收;
+                for (msgStart = 0; recvLen - msgStart >= Marshal.SizeOf(typeof(MSG_HEAD_ST)); msgStart += msgLen)
                 {
-                    //登录请求;
-                    case (byte)MSG_TYPE_EN.MSG_GW_ONLINE:  //网关在线报文
-                        {
-                            MSG_ONLINE_ST devOnlineData = (MSG_ONLINE_ST)mCommObj.COM_BytesToStruct(recvBuf, 0, recvLen, typeof(MSG_ONLINE_ST));
-                            gwSn = Encoding.Default.GetString(devOnlineData.account).TrimEnd('\0');
-                            sendLen = message.Msg_BuildResp(sendBuf, MSG_TYPE_EN.MSG_GW_ONLINE, MSG_ERROR_CODE_EN.MSG_OK, null, 0);
+                    sendLen = 0;
+                    //如果有数据，那么开始处理数据;
+                    MSG_HEAD_ST head = (MSG_HEAD_ST)mCommObj.COM_BytesToStruct(recvBuf, msgStart, recvLen, typeof(MSG_HEAD_ST));
+                    if (head.msgType == (byte)MSG_TYPE_EN.MSG_GW_ONLINE)
+                    {
+                        msgLen = Marshal.SizeOf(typeof(MSG_ONLINE_ST));
+                    }
+                    else if (head.msgType == (byte)MSG_TYPE_EN.MSG_KEEP_ALIVE)
+                    {
+                        msgLen = Marshal.SizeOf(typeof(MSG_HEAD_ST));
+                    }
+                    else if (head.msgType == (byte)MSG_TYPE_EN.MSG_DATA_485 || head.msgType == (byte)MSG_TYPE_EN.MSG_DATA_232)
+                    {
+                        //头4 + packetTotal 2 + packetCur 2 + dataLen 2 + 数据，最长为MSG_DATA_ST的长度
+                        msgLen = (recvLen - msgStart < 10) ? 10 : Math.Min(10 + BitConverter.ToUInt16(recvBuf, msgStart + 8), Marshal.SizeOf(typeof(MSG_DATA_ST)));
+                    }
+                    else
+                    {
+                        msgLen = recvLen - msgStart; //其他报文丢弃余下数据
+                    }
+                    if (recvLen - msgStart < msgLen)
+                    {
+                        break;
+                    }
+                    switch (head.msgType)
+                    {
+                        //登录请求;
+                        case (byte)MSG_TYPE_EN.MSG_GW_ONLINE:  //网关在线报文
+                            {
+                                MSG_ONLINE_ST devOnlineData = (MSG_ONLINE_ST)mCommObj.COM_BytesToStruct(recvBuf, msgStart, recvLen, typeof(MSG_ONLINE_ST));
+                                gwSn = Encoding.Default.GetString(devOnlineData.account).TrimEnd('\0');
+                                sendLen = message.Msg_BuildResp(sendBuf, MSG_TYPE_EN.MSG_GW_ONLINE, MSG_ERROR_CODE_EN.MSG_OK, null, 0);
 
-                            Gateway_UpdateDictionary(gwSn, gwVpnIp, sock);
-                            Log_AppendLog("网关【" + gwSn + "】上线：" + gwVpnIp);
-                            break;
-                        }
-                    //心跳请求
-                    case (byte)MSG_TYPE_EN.MSG_KEEP_ALIVE:
-                        {
-                            //组成回报文;
-                            sendLen = message.Msg_BuildResp(sendBuf, MSG_TYPE_EN.MSG_KEEP_ALIVE, MSG_ERROR_CODE_EN.MSG_OK, null, 0);
-                            break;
-                        }
-                    case (byte)MSG_TYPE_EN.MSG_DATA_485:
-                        {
-                            MSG_DATA_ST messageData = (MSG_DATA_ST)mCommObj.COM_BytesToStruct(recvBuf, 0, recvLen, typeof(MSG_DATA_ST));
-                            Gateway_Send2Com(gwSn, InterfaceType.IF_RS485, messageData.data, messageData.dataLen);
-                            break;
-                        }
-                    case (byte)MSG_TYPE_EN.MSG_DATA_232:
-                        {
-                            MSG_DATA_ST messageData = (MSG_DATA_ST)mCommObj.COM_BytesToStruct(recvBuf, 0, recvLen, typeof(MSG_DATA_ST));
-                            Gateway_Send2Com(gwSn, InterfaceType.IF_RS232, messageData.data, messageData.dataLen);
-                            break;
-                        }
-                    default:
-                        {
-                            break;
-                        }
-                }
+                                Gateway_UpdateDictionary(gwSn, gwVpnIp, sock);
+                                Log_AppendLog("网关【" + gwSn + "】上线：" + gwVpnIp);
+                                break;
+                            }
+                        //心跳请求
+                        case (byte)MSG_TYPE_EN.MSG_KEEP_ALIVE:
+                            {
+                                //组成回报文;
+                                sendLen = message.Msg_BuildResp(sendBuf, MSG_TYPE_EN.MSG_KEEP_ALIVE, MSG_ERROR_CODE_EN.MSG_OK, null, 0);
+                                break;
+                            }
+                        case (byte)MSG_TYPE_EN.MSG_DATA_485:
+                            {
+                                MSG_DATA_ST messageData = (MSG_DATA_ST)mCommObj.COM_BytesToStruct(recvBuf, msgStart, recvLen, typeof(MSG_DATA_ST));
+                                Gateway_Send2Com(gwSn, InterfaceType.IF_RS485, messageData.data, messageData.dataLen);
+                                break;
+                            }
+                        case (byte)MSG_TYPE_EN.MSG_DATA_232:
+                            {
+                                MSG_DATA_ST messageData = (MSG_DATA_ST)mCommObj.COM_BytesToStruct(recvBuf, msgStart, recvLen, typeof(MSG_DATA_ST));
+                                Gateway_Send2Com(gwSn, InterfaceType.IF_RS232, messageData.data, messageData.dataLen);
+                                break;
+                            }
+                        default:
+                            {
+                                break;
+                            }
+                    }
 
-                //需要发送数据，数据不为空回复;
-                if (sendLen > 0)
-                {
-                    Vpn_SendData(sock, sendBuf, sendLen);
+                    //需要发送数据，数据不为空回复;
+                    if (sendLen > 0)
+                    {
+                        Vpn_SendData(sock, sendBuf, sendLen);
+                    }
                 }
+                keepLen = recvLen - msgStart;
+                Array.Copy(recvBuf, msgStart, recvBuf, 0, keepLen);
             }
 
             //连接异常，下线处理
-            mClientSocket.Remove(endPoint);
-            mClientRecvThread.Remove(endPoint);
+            lock (mClientSocket)
+            {
+                mClientSocket.Remove(endPoint);
+                mClientRecvThread.Remove(endPoint);
+            }
             try
             {
                 sock.Close();
@@ -331,7 +371,10 @@ namespace Remote
                 gw.com485.Vspc_Delete(this.mVspcCtrl.mCtrl);
                 gw.com232.Vspc_Delete(this.mVspcCtrl.mCtrl);
             }
-            this.mGwDictionary.Clear();
+            lock (this.mGwDictionary)
+            {
+                this.mGwDictionary.Clear();
+            }
         }
 
         public bool Gateway_CheckNetIp(string gwSn)
@@ -432,29 +475,35 @@ namespace Remote
 
         public void Gateway_UpdateDictionary(string gwSn, string gwVpnIp, Socket vpnSocket)
         {
-            if (this.mGwDictionary.ContainsKey(gwSn))
+            lock (this.mGwDictionary) //网关线程调用，界面线程同时增删网关
             {
-                GatewayInfo gw = this.mGwDictionary[gwSn];
-                gw.vpnIp = gwVpnIp;
-                gw.vpnSocket = vpnSocket;
-                gw.state = GwState.connected;
+                if (this.mGwDictionary.ContainsKey(gwSn))
+                {
+                    GatewayInfo gw = this.mGwDictionary[gwSn];
+                    gw.vpnIp = gwVpnIp;
+                    gw.vpnSocket = vpnSocket;
+                    gw.state = GwState.connected;
+                }
             }
         }
 
         public void Gateway_Disconnect(string gwSn)
         {
-            if (this.mGwDictionary.ContainsKey(gwSn))
+            lock (this.mGwDictionary) //串口线程同时使用vpnSocket
             {
-                GatewayInfo gw = this.mGwDictionary[gwSn];
-                gw.vpnIp = "";
-                try
+                if (this.mGwDictionary.ContainsKey(gwSn))
                 {
-                    gw.vpnSocket.Close();
+                    GatewayInfo gw = this.mGwDictionary[gwSn];
+                    gw.vpnIp = "";
+                    try
+                    {
+                        gw.vpnSocket.Close();
+                    }
+                    catch
+                    { }
+                    gw.vpnSocket = null;
+                    gw.state = Remote.GwState.disconnected;
                 }
-                catch
-                { }
-                gw.vpnSocket = null;
-                gw.state = Remote.GwState.disconnected;
             }
         }
 
@@ -516,7 +565,10 @@ namespace Remote
             mGwDataTable.Rows.Add(row);
 
             GatewayInfo gw = new GatewayInfo(id, name, sn, ethip, (GwState)state, Gateway_VspcRecvCb);
-            this.mGwDictionary.Add(sn, gw);
+            lock (this.mGwDictionary) //网关和串口线程也读此字典
+            {
+                this.mGwDictionary.Add(sn, gw);
+            }
         }
 
         public void Gateway_UpdateList(uint id, string name, string sn, string ethip, byte state)
@@ -580,7 +632,10 @@ namespace Remote
                             GatewayInfo gw = this.mGwDictionary[rowSn];
                             gw.com485.Vspc_Delete(this.mVspcCtrl.mCtrl);
                             gw.com232.Vspc_Delete(this.mVspcCtrl.mCtrl);
-                            this.mGwDictionary.Remove(rowSn);
+                            lock (this.mGwDictionary)
+                            {
+                                this.mGwDictionary.Remove(rowSn);
+                            }
                         }
                     }
                 }
@@ -594,7 +649,10 @@ namespace Remote
                 gw.com485.Vspc_Delete(this.mVspcCtrl.mCtrl);
                 gw.com232.Vspc_Delete(this.mVspcCtrl.mCtrl);
             }
-            this.mGwDictionary.Clear();
+            lock (this.mGwDictionary)
+            {
+                this.mGwDictionary.Clear();
+            }
             this.mGwDataTable.Rows.Clear();
             gw_list.Refresh();
         }
@@ -616,9 +674,13 @@ namespace Remote
         public bool Gateway_Send2Com(string gwSn, InterfaceType ifType, byte[] data, int dataLen)
         {
             bool result = false;
-            if (this.mGwDictionary.ContainsKey(gwSn))
+            GatewayInfo gw;
+            lock (this.mGwDictionary) //网关线程调用，界面线程同时增删网关
             {
-                GatewayInfo gw = this.mGwDictionary[gwSn];
+                this.mGwDictionary.TryGetValue(gwSn, out gw);
+            }
+            if (gw != null)
+            {
                 if (ifType == InterfaceType.IF_RS485)
                 {
                     gw.com485.Vspc_OnSend(data, dataLen);
@@ -627,34 +689,38 @@ namespace Remote
                 {
                     gw.com232.Vspc_OnSend(data, dataLen);
                 }
+                result = true;
             }
             return result;
         }
 
         public bool Gateway_VspcRecvCb(string gwSn, int ifType, byte[] recvData, int dataLen)
         {
-            if (this.mGwDictionary.ContainsKey(gwSn))
+            lock (this.mGwDictionary) //串口线程调用，界面线程同时增删网关
             {
-                GatewayInfo gw = this.mGwDictionary[gwSn];
-                if (gw.vpnSocket == null)
+                if (this.mGwDictionary.ContainsKey(gwSn))
                 {
-                    return false;
-                }
-
-                if (ifType == (int)wyVspc.InterfaceType.IF_RS485)
-                {
-                    Vpn_Send2Net(gw.vpnSocket, MSG_TYPE_EN.MSG_DATA_485, recvData, dataLen);
-                }
-                else if (ifType == (int)wyVspc.InterfaceType.IF_RS232)
-                {
-                    if ((1 == dataLen) && (5 == recvData[0]))
+                    GatewayInfo gw = this.mGwDictionary[gwSn];
+                    if (gw.vpnSocket == null)
                     {
-                        recvData[0] = 6;
-                        gw.com232.Vspc_OnSend(recvData, 1);
+                        return false;
                     }
-                    else
+
+                    if (ifType == (int)wyVspc.InterfaceType.IF_RS485)
                     {
-                        Vpn_Send2Net(gw.vpnSocket, MSG_TYPE_EN.MSG_DATA_232, recvData, dataLen);
+                        Vpn_Send2Net(gw.vpnSocket, MSG_TYPE_EN.MSG_DATA_485, recvData, dataLen);
+                    }
+                    else if (ifType == (int)wyVspc.InterfaceType.IF_RS232)
+                    {
+                        if ((1 == dataLen) && (5 == recvData[0]))
+                        {
+                            recvData[0] = 6;
+                            gw.com232.Vspc_OnSend(recvData, 1);
+                        }
+                        else
+                        {
+                            Vpn_Send2Net(gw.vpnSocket, MSG_TYPE_EN.MSG_DATA_232, recvData, dataLen);
+                        }
                     }
                 }
             }

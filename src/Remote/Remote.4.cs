@@ -246,7 +246,7 @@ namespace Remote
                 if (p.Id != thisProc.Id)
                 {
                     if (System.Reflection.Assembly.GetExecutingAssembly().Location.
-                                                    Replace("/", "\\") == thisProc.MainModule.FileName)
+                                                    Replace("/", "\\") == p.MainModule.FileName)
                         return p;
                 }
             }

@@ -38,9 +38,9 @@ namespace Remote
         
         private static string mRunDir = System.Environment.CurrentDirectory + "\\";
 
-        //升级相关
-        private static string mUpgradeExeUrl = "http://updates.example/pcTools/upgrade/"; 
-        private static string mAppUrl = "http://updates.example/pcTools/Remote/"; 
+        //升级相关（HTTPS：下载的升级程序会被运行）
+        private static string mUpgradeExeUrl = "https://updates.example/pcTools/upgrade/"; 
+        private static string mAppUrl = "https://updates.example/pcTools/Remote/"; 
         private static string mUpgradeName = "upgrade.exe";
         private static string mAppName = "Remote.exe";
         private static string mIniName = "config.ini";
@@ -595,6 +595,7 @@ namespace Remote
                     {
                         found = true;
                     }
+                    key.Close();
                 }
             }
             catch
@@ -642,6 +643,7 @@ namespace Remote
                     }
                 }
                 found = autoRun;
+                key.Close();
             }
             catch
             {
@@ -655,7 +657,9 @@ namespace Remote
         {
             StringBuilder temp = new StringBuilder(200);
             GetPrivateProfileString(section, key, "", temp, 200, filePath);
-            return int.Parse(temp.ToString());
+            int value;
+            int.TryParse(temp.ToString(), out value); //缺少或为空时为0
+            return value;
         }
 
         private void Profile_WriteIntValue(string section, string key, int value, string filePath)
@@ -705,12 +709,12 @@ namespace Remote
 
                 if (tmpUpgradeVer < newUpgradeVer)
                 {
-                    //下载新的升级程序
-                    mUpgrade.Upgrade_Download(mUpgradeExeUrl, mUpgradeName, mUpgradeName);
-
-                    //修改本地升级程序版本
-                    Profile_WriteIntValue(INI_VER_SECTION, UPGRADE_VERCODE_KEY, newUpgradeVer, mRunDir + mIniName);
-                    Profile_WriteStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, Profile_ReadStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, mRunDir + mIniName_), mRunDir + mIniName);
+                    //下载新的升级程序，成功后修改本地升级程序版本
+                    if (mUpgrade.Upgrade_Download(mUpgradeExeUrl, mUpgradeName, mUpgradeName))
+                    {
+                        Profile_WriteIntValue(INI_VER_SECTION, UPGRADE_VERCODE_KEY, newUpgradeVer, mRunDir + mIniName);
+                        Profile_WriteStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, Profile_ReadStringValue(INI_VER_SECTION, UPGRADE_VERNAME_KEY, mRunDir + mIniName_), mRunDir + mIniName);
+                    }
                 }
 
                 int tmpAppVer = Profile_ReadIntValue(INI_VER_SECTION, APP_VERCODE_KEY, mRunDir + mIniName);

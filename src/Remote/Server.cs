@@ -44,13 +44,13 @@ namespace Remote {
             WellKnownServiceTypeEntry Remote_GetEntitys_Edoc_EdocSampleType = new WellKnownServiceTypeEntry(typeof(Remote.GetEntity.Edoc.EdocSampleType), typeof(Remote.GetEntity.Edoc.EdocSampleType).ToString(), WellKnownObjectMode.Singleton);
             RemotingConfiguration.RegisterWellKnownServiceType(Remote_GetEntitys_Edoc_EdocSampleType);
 
-            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSample = new WellKnownServiceTypeEntry(typeof(Remote.GetEntity.Edoc.EdocSample), typeof(Remote.GetEntity.Edoc.EdocSample).ToString(), WellKnownObjectMode.Singleton);
+            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSample = new WellKnownServiceTypeEntry(typeof(Remote.Cache.Edoc.EdocSample), typeof(Remote.Cache.Edoc.EdocSample).ToString(), WellKnownObjectMode.Singleton);
             RemotingConfiguration.RegisterWellKnownServiceType(Remote_Cache_GetEntitys_Edoc_EdocSample);
-            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleText = new WellKnownServiceTypeEntry(typeof(Remote.GetEntity.Edoc.EdocSampleText), typeof(Remote.GetEntity.Edoc.EdocSampleText).ToString(), WellKnownObjectMode.Singleton);
+            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleText = new WellKnownServiceTypeEntry(typeof(Remote.Cache.Edoc.EdocSampleText), typeof(Remote.Cache.Edoc.EdocSampleText).ToString(), WellKnownObjectMode.Singleton);
             RemotingConfiguration.RegisterWellKnownServiceType(Remote_Cache_GetEntitys_Edoc_EdocSampleText);
-            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleTextType = new WellKnownServiceTypeEntry(typeof(Remote.GetEntity.Edoc.EdocSampleTextType), typeof(Remote.GetEntity.Edoc.EdocSampleTextType).ToString(), WellKnownObjectMode.Singleton);
+            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleTextType = new WellKnownServiceTypeEntry(typeof(Remote.Cache.Edoc.EdocSampleTextType), typeof(Remote.Cache.Edoc.EdocSampleTextType).ToString(), WellKnownObjectMode.Singleton);
             RemotingConfiguration.RegisterWellKnownServiceType(Remote_Cache_GetEntitys_Edoc_EdocSampleTextType);
-            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleType = new WellKnownServiceTypeEntry(typeof(Remote.GetEntity.Edoc.EdocSampleType), typeof(Remote.GetEntity.Edoc.EdocSampleType).ToString(), WellKnownObjectMode.Singleton);
+            WellKnownServiceTypeEntry Remote_Cache_GetEntitys_Edoc_EdocSampleType = new WellKnownServiceTypeEntry(typeof(Remote.Cache.Edoc.EdocSampleType), typeof(Remote.Cache.Edoc.EdocSampleType).ToString(), WellKnownObjectMode.Singleton);
             RemotingConfiguration.RegisterWellKnownServiceType(Remote_Cache_GetEntitys_Edoc_EdocSampleType);
 
             //Remote.GetEntity.SysLanguage;

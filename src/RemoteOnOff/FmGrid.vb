@@ -80,8 +80,8 @@ Public Class FmGrid
 
 
         ' NewRowIndex excludes the blank new-row placeholder, and is -1 when rows cannot be added,
-        ' so nothing is removed then.
-        If e.RowIndex < Me.DGV1.NewRowIndex And Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
+        ' so nothing is removed then. A header (row or column -1) removes nothing either.
+        If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso e.RowIndex < Me.DGV1.NewRowIndex AndAlso Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
             ' Removed through the binding source, so that the row leaves Dt1 and the file too.
             Me.Dt1BindingSource.RemoveAt(e.RowIndex)
             DropBlankRows()
@@ -90,9 +90,9 @@ Public Class FmGrid
 
     Private Sub FmGrid_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' Edits reach the file only here, on every close. The relative path resolves against the
-        ' current working directory.
+        ' current working directory. A file that could not be read is left as it is.
         DropBlankRows()
-        Ds1.WriteXml(mXMLpath)
+        If BtEdit.Enabled Then Ds1.WriteXml(mXMLpath)
     End Sub
 
     Private Sub FmGrid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -107,9 +107,10 @@ Public Class FmGrid
             Try
                 Ds1.ReadXml(mXMLpath)
             Catch ex As Exception
-                ' A read failure only shows a message, and the form opens with whatever rows were
-                ' read.
+                ' A read failure shows a message, and the form opens with whatever rows were read,
+                ' for viewing only: editing is off and the close does not write over the file.
                 MsgBox("XMLファイルを読めません", MsgBoxStyle.Critical, "")
+                BtEdit.Enabled = False
 
             End Try
         End If

@@ -81,11 +81,12 @@ Public Class FmOnOff
                 System.Net.IPAddress.Parse(My.Settings.WolAddress)
 
             Dim ep As New System.Net.IPEndPoint(destIP, Port)
-            Dim uc As New System.Net.Sockets.UdpClient()
+            Using uc As New System.Net.Sockets.UdpClient()
 
-            uc.Send(data, data.Length, ep)
+                uc.Send(data, data.Length, ep)
 
-            uc.Close()
+                uc.Close()
+            End Using
             ' -1 means success and 0 means failure. Assigned to a Boolean, -1 becomes True and 0
             ' becomes False.
             Return -1
@@ -159,7 +160,7 @@ Public Class FmOnOff
                     Dim winSys As WS
                     winSys.MAC = params(1)
                     Dim resWol As Boolean = Wol(winSys)
-                    Console.WriteLine("On " & params(1))
+                    Console.WriteLine("On " & params(1) & If(resWol, "", ": エラー"))
                 End If
                 ' With two arguments the form closes even if the first one is not "on".
                 Me.Close()

@@ -88,6 +88,7 @@ namespace lormeRex
          *            version --- APP的版本,如EX3000V100
          *            account --- 账户
          *            password --- 密码
+         *            超出字段长度的部分截去
          * 返回值  ： 构建的报文长度
          */
         public int Msg_BuildOnlineReq(byte[] outBuf,string version, string account, string password)
@@ -108,15 +109,15 @@ namespace lormeRex
 
 
             bArray = System.Text.Encoding.Default.GetBytes(version);
-            Array.Copy(bArray, onlinePack.version, bArray.Length);
+            Array.Copy(bArray, onlinePack.version, Math.Min(bArray.Length, MSG_VER_NAME_LEN));
 
 
             bArray = System.Text.Encoding.Default.GetBytes(account);
-            Array.Copy(bArray, onlinePack.account, bArray.Length);
+            Array.Copy(bArray, onlinePack.account, Math.Min(bArray.Length, MSG_ACCOUNT_LEN));
 
 
             bArray = System.Text.Encoding.Default.GetBytes(password);
-            Array.Copy(bArray, onlinePack.password, bArray.Length);
+            Array.Copy(bArray, onlinePack.password, Math.Min(bArray.Length, MSG_PASSWORD_LEN));
 
 
             return cmd.COM_StructToBytes(onlinePack, outBuf);

@@ -12,7 +12,8 @@ with its SN; it keeps its link with MSG_KEEP_ALIVE every 10 s (as the PC does wi
 the PC drops a link that is silent for about 26 s), prints "SN keep-alive answered" for each of
 the PC's answers, answers the PC's keep-alives, appends each data message it receives to gateway-data.log
 ("SN 485|232 hex") in --dir, and closes its link on MSG_DISCONNECT_VPN. A run gives it bytes to send on
-127.0.0.1:60929, a line "SN 485|232 hex" each; a line "SN drop" has it drop its link.
+127.0.0.1:60929, a line "SN 485|232 hex" each (several hex: several messages, sent as one stream cut
+in two at its middle); a line "SN drop" has it drop its link.
 
 Options: --port, --data-port, --vpn-addr (the VPN server's address that MSG_GET_VPN_ADDR answers),
 --silent-after N (stop answering after N seconds, to try the client's timeout), --verify FILE
@@ -127,19 +128,26 @@ def keep_alive(sn, s):
                 return
 
 
-def send_to_pc(sn, kind, data):
+def send_to_pc(sn, kind, messages):
+    """Several messages go as one stream cut in two at its middle, 0.3 s apart, as TCP may
+    deliver them: one read holds more than one message, and one message spans two reads."""
     with lock:
         s = gateways_online.get(sn)
     if s is None:
         return False
     t = DATA_485 if kind == "485" else DATA_232
-    s.sendall(head(t) + struct.pack("<HHH", 1, 1, len(data)) + data)
+    stream = b"".join(head(t) + struct.pack("<HHH", 1, 1, len(data)) + data for data in messages)
+    if len(messages) > 1:
+        s.sendall(stream[:len(stream) // 2])
+        time.sleep(0.3)
+        stream = stream[len(stream) // 2:]
+    s.sendall(stream)
     return True
 
 
 def data_port(port):
-    """127.0.0.1:port takes lines "SN 485|232 hex" and has that gateway send the bytes, or
-    "SN drop" and has it drop its link."""
+    """127.0.0.1:port takes lines "SN 485|232 hex [hex...]" and has that gateway send the bytes,
+    a message for each hex, or "SN drop" and has it drop its link."""
     srv = socket.create_server(("127.0.0.1", port))
     while True:
         c, _ = srv.accept()
@@ -152,8 +160,8 @@ def data_port(port):
                     if s:
                         s.shutdown(socket.SHUT_RDWR)
                     c.sendall(b"OK\n" if s else b"OFFLINE\n")
-                elif len(parts) == 3:
-                    ok = send_to_pc(parts[0], parts[1], bytes.fromhex(parts[2]))
+                elif len(parts) >= 3:
+                    ok = send_to_pc(parts[0], parts[1], [bytes.fromhex(h) for h in parts[2:]])
                     c.sendall(b"OK\n" if ok else b"OFFLINE\n")
 
 

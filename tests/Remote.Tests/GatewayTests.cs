@@ -52,10 +52,15 @@ public class GatewayTests
         return s;
     }
 
-    static string Read(Socket s)
+    static string Read(Socket s, int len = 1)
     {
         var buf = new byte[64];
-        return Encoding.ASCII.GetString(buf, 0, s.Receive(buf));
+        int n = 0;
+        do
+        {
+            n += s.Receive(buf, n, buf.Length - n, SocketFlags.None);
+        } while (n < len);
+        return Encoding.ASCII.GetString(buf, 0, n);
     }
 
     static void GatewaySends(string line)
@@ -108,6 +113,9 @@ public class GatewayTests
                     Assert.Equal("ABC", Read(p485));
                     GatewaySends("SN0001 232 44");
                     Assert.Equal("D", Read(p232));
+                    // Messages that come together in one read or split across two.
+                    GatewaySends("SN0001 485 414243 444546 474849");
+                    Assert.Equal("ABCDEFGHI", Read(p485, 9));
                     p485.Send(Encoding.ASCII.GetBytes("xyz"));
                     Assert.True(GatewayGot(server, "SN0001 485 78797a"));
                     p232.Send(new byte[] { 5 });

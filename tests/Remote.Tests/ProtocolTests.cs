@@ -29,6 +29,11 @@ public class ProtocolTests
         var back = (MSG_ONLINE_ST)mCommon.COM_BytesToStruct(buf, 0, len, typeof(MSG_ONLINE_ST));
         Assert.Equal("demo", Encoding.Default.GetString(back.account).TrimEnd('\0'));
         Assert.Equal("1a1dc91c907325c69271ddf0c944bc72", Encoding.Default.GetString(back.password).TrimEnd('\0'));
+
+        // A version as long as the documented example (EX3000V100) is cut to its eight bytes.
+        Assert.Equal(len, mMessage.Msg_BuildOnlineReq(buf, "EX3000V100", "demo", "x"));
+        back = (MSG_ONLINE_ST)mCommon.COM_BytesToStruct(buf, 0, len, typeof(MSG_ONLINE_ST));
+        Assert.Equal("EX3000V1", Encoding.Default.GetString(back.version));
     }
 
     [Fact]

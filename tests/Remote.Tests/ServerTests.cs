@@ -1,7 +1,10 @@
 using System;
 using System.Data;
 using System.Diagnostics;
+using System.IO;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Windows.Forms;
 using Xunit;
 
@@ -133,6 +136,55 @@ public class ServerTests
             {
                 Harness.Exit(r);
             }
+        }
+    }
+
+    static byte[] Reply(byte type, byte[] data)
+    {
+        return new byte[] { 0xAA, 0xBB, 1, (byte)(type | 0x80), 0, (byte)data.Length, (byte)(data.Length >> 8) }.Concat(data).ToArray();
+    }
+
+    [Fact]
+    public void RepliesArrivingTogetherOrSplitAreEachHandled()
+    {
+        var listener = new TcpListener(IPAddress.Loopback, 60928);
+        listener.Start();
+        var r = LoggedIn(null);
+        Socket pc = null;
+        try
+        {
+            Assert.True(Harness.WaitFor(() => listener.Pending(), 10000));
+            pc = listener.AcceptSocket();
+            pc.Receive(new byte[4096]);     // the login request
+            // Its reply and three lists of 33 gateways in one write: more than the client's
+            // 4096-byte buffer holds, so the last list comes in two reads.
+            var stream = new MemoryStream();
+            stream.Write(Reply(2, new byte[0]), 0, 7);
+            for (int list = 0; list < 3; list++)
+            {
+                var data = new MemoryStream();
+                for (int i = 1; i <= 33; i++)
+                {
+                    string sn = "SN" + (list * 33 + i);
+                    data.Write(BitConverter.GetBytes((uint)(list * 33 + i)), 0, 4);
+                    foreach (var field in new[] { Tuple.Create("GW", 14), Tuple.Create(sn, 26), Tuple.Create("192.168.1.5", 16) })
+                    {
+                        data.Write(System.Text.Encoding.ASCII.GetBytes(field.Item1.PadRight(field.Item2, '\0')), 0, field.Item2);
+                    }
+                    data.WriteByte(1);
+                }
+                stream.Write(Reply(8, data.ToArray()), 0, 7 + (int)data.Length);
+            }
+            pc.Send(stream.ToArray());
+            Harness.WaitLog(r, "登录成功。");
+            Assert.True(Harness.WaitFor(() => Harness.Gateways(r).Rows.Count == 99, 10000));
+            Assert.NotNull(Row(r, "SN99"));
+        }
+        finally
+        {
+            Harness.Exit(r);
+            if (pc != null) pc.Close();
+            listener.Stop();
         }
     }
 

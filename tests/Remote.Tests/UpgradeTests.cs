@@ -5,8 +5,8 @@ using System.Linq;
 using System.Windows.Forms;
 using Xunit;
 
-// The upgrade check against a local HTTP server (the hosts file points updates.example at
-// 127.0.0.1), and the install command, through the host program stand-ins laid in the run folder.
+// The upgrade check against the update server stand-in, HTTPS on 127.0.0.1 (the hosts file points
+// updates.example there), and the install command, through the host program stand-ins laid in the run folder.
 [Collection("remote")]
 public class UpgradeTests
 {
@@ -19,9 +19,9 @@ public class UpgradeTests
 
     static Process Http(string dir)
     {
-        var p = Process.Start(new ProcessStartInfo("python3", "-m http.server 80 --bind 127.0.0.1 --directory " + dir)
+        var p = Process.Start(new ProcessStartInfo("bash", Path.Combine(Harness.Root, "stubs/updates/start.sh") + " " + dir)
         { UseShellExecute = false, RedirectStandardError = true, RedirectStandardOutput = true });
-        Assert.True(Harness.WaitFor(() => Harness.Listening(80), 5000));
+        Assert.True(Harness.WaitFor(() => Harness.Listening(443), 10000));
         return p;
     }
 
@@ -57,6 +57,13 @@ public class UpgradeTests
             Process http = Http(web);
             try
             {
+                // A configuration without its versions reads them as 0: nothing changes, the timer goes on.
+                File.WriteAllText(Path.Combine(web, "pcTools/Remote/config.ini"), "[VERSION]\n");
+                Tick(r);
+                Assert.Equal(Ini("1", "1", "1.0"), File.ReadAllText(ini));
+                Assert.True(timer.Enabled);
+                File.WriteAllText(Path.Combine(web, "pcTools/Remote/config.ini"), Ini("2", "3", "3.0"));
+
                 timer.Interval = 3000;
                 using (var no = new Dialogs(DialogResult.No))
                 {
@@ -75,7 +82,7 @@ public class UpgradeTests
                 }
                 Assert.True(r.IsDisposed);
                 Assert.True(Harness.WaitFor(() => File.Exists(Ran), 5000));
-                Assert.Equal("upgrade.exe http://updates.example/pcTools/Remote/|Remote.exe|config.ini|config_.ini\n", File.ReadAllText(Ran));
+                Assert.Equal("upgrade.exe https://updates.example/pcTools/Remote/|Remote.exe|config.ini|config_.ini\n", File.ReadAllText(Ran));
             }
             finally
             {

@@ -87,6 +87,12 @@ Public Class FmGridTests
         Assert.Equal("編集終了", bt.Text)
         Assert.True(dgv.Columns("del").Visible)
         Assert.Equal(4, dgv.Rows.Count)
+        ' The delete column's header and a row header remove nothing (Windows' grid raises
+        ' CellContentClick for headers; Mono's does not, so the handler is called here).
+        For Each cell In {New DataGridViewCellEventArgs(dgv.Columns("del").Index, -1), New DataGridViewCellEventArgs(-1, 0)}
+            GetType(FmGrid).GetMethod("DataGridView1_CellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid(), {dgv, cell})
+        Next
+        Assert.Equal(4, dgv.Rows.Count)
         ClickCell(dgv, "colTx", 3)
         Xdo("type --delay 50 new")
         Xdo("key Tab type --delay 50 WS74")
@@ -113,6 +119,27 @@ Public Class FmGridTests
         Dim savedRows = saved.Tables("Dt1").Rows.Cast(Of Data.DataRow)().Select(Function(r) r("Tx") & "|" & r("WS") & "|" & r("PW")).ToArray()
         Assert.Equal({"two|\\WS72|pw2", "three|\\WS73|", "new|WS74|pw4"}, savedRows)
         Assert.Equal(shown, savedRows)
+    End Sub
+
+    <Fact>
+    Public Sub UnreadableFileIsOnlyViewedAndKept()
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "grid-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim damaged = "<Ds1><Dt1><Tx>one</Tx><WS>\\WS71</WS></Dt1><Dt1><Tx>two</Tx><WS>"
+        File.WriteAllText("GridData.xml", damaged)
+        ' Answers the message box that the load shows.
+        Dim timer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler timer.Tick, Sub()
+                                   For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                       box.DialogResult = DialogResult.OK
+                                   Next
+                               End Sub
+        timer.Start()
+        Dim fm As New FmGrid()
+        fm.Show()
+        timer.Dispose()
+        Assert.False(FmOnOffTests.Find(fm, "BtEdit").Enabled)
+        fm.Close()
+        Assert.Equal(damaged, File.ReadAllText("GridData.xml"))
     End Sub
 
     <Fact>
