@@ -83,6 +83,9 @@ Public Class FmGrid
         ' so nothing is removed then. A header (row or column -1) removes nothing either.
         If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 AndAlso e.RowIndex < Me.DGV1.NewRowIndex AndAlso Me.DGV1.Columns(e.ColumnIndex).Name = "del" Then
             ' Removed through the binding source, so that the row leaves Dt1 and the file too.
+            ' Mono: the current cell is let go first; left on the removed row, it points past the
+            ' rows when that row was the last one, and the grid throws on every later move.
+            Me.DGV1.CurrentCell = Nothing
             Me.Dt1BindingSource.RemoveAt(e.RowIndex)
             DropBlankRows()
         End If

@@ -79,7 +79,7 @@ Public Class FmGridTests
         cb.Checked = True
         Assert.True(dgv.Columns("colPW").Visible)
 
-        ' Edit mode: a row is added through the new row with the keyboard, one is removed.
+        ' Edit mode: a row is added through the new row with the keyboard, two are removed.
         Dim bt As Button = FmOnOffTests.Find(Grid(), "BtEdit")
         Raise(dgv, "OnCellContentClick", "del", 0)
         Assert.Equal(3, dgv.Rows.Count)
@@ -93,7 +93,10 @@ Public Class FmGridTests
             GetType(FmGrid).GetMethod("DataGridView1_CellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid(), {dgv, cell})
         Next
         Assert.Equal(4, dgv.Rows.Count)
-        ClickCell(dgv, "colTx", 3)
+        ' The last row, just above the new row, is removed too.
+        ClickCell(dgv, "del", 2)
+        Assert.Equal(3, dgv.Rows.Count)
+        ClickCell(dgv, "colTx", 2)
         Xdo("type --delay 50 new")
         Xdo("key Tab type --delay 50 WS74")
         Xdo("key Tab type --delay 50 127.0.0.4")
@@ -117,7 +120,7 @@ Public Class FmGridTests
         Dim saved As New Ds1()
         saved.ReadXml("GridData.xml")
         Dim savedRows = saved.Tables("Dt1").Rows.Cast(Of Data.DataRow)().Select(Function(r) r("Tx") & "|" & r("WS") & "|" & r("PW")).ToArray()
-        Assert.Equal({"two|\\WS72|pw2", "three|\\WS73|", "new|WS74|pw4"}, savedRows)
+        Assert.Equal({"two|\\WS72|pw2", "new|WS74|pw4"}, savedRows)
         Assert.Equal(shown, savedRows)
     End Sub
 
@@ -135,10 +138,13 @@ Public Class FmGridTests
                                End Sub
         timer.Start()
         Dim fm As New FmGrid()
-        fm.Show()
-        timer.Dispose()
-        Assert.False(FmOnOffTests.Find(fm, "BtEdit").Enabled)
-        fm.Close()
+        Try
+            fm.Show()
+            timer.Dispose()
+            Assert.False(FmOnOffTests.Find(fm, "BtEdit").Enabled)
+        Finally
+            fm.Close()
+        End Try
         Assert.Equal(damaged, File.ReadAllText("GridData.xml"))
     End Sub
 
