@@ -3,14 +3,15 @@
 # (the hosts file points that name at 127.0.0.1). Makes a certificate authority and a certificate
 # for updates.example in pki/ where none exists, and adds the authority to Mono's trust store of
 # this user (cert-sync --user), so that Remote's HTTPS download trusts the server. Each authority
-# has a name of its own: the store keeps one authority a name.
+# has a name of its own (the store files it by name) and an RSA key (cert-sync takes an EC
+# authority for one it already has once the store holds any).
 # Usage: start.sh DIR; it runs in the foreground (stop it with kill).
 # start.sh --make-pki only makes the certificates and trusts the authority.
 set -e
 cd "$(dirname "$0")"
 mkdir -p pki
 if [ ! -f pki/server.crt ]; then
-  openssl req -x509 -newkey ec -pkeyopt ec_paramgen_curve:prime256v1 -nodes -days 3650 \
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 \
     -subj "/CN=updates-stand-in-ca-$(date +%s%N)" -addext basicConstraints=critical,CA:TRUE \
     -addext keyUsage=critical,keyCertSign,cRLSign -keyout pki/ca.key -out pki/ca.crt 2>/dev/null
   openssl req -newkey ec -pkeyopt ec_paramgen_curve:prime256v1 -nodes -subj /CN=updates.example \
