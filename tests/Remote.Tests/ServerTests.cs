@@ -139,9 +139,10 @@ public class ServerTests
         }
     }
 
-    static byte[] Reply(byte type, byte[] data)
+    static void WriteReply(MemoryStream stream, lormeRex.MSG_TYPE_EN type, byte[] data)
     {
-        return new byte[] { 0xAA, 0xBB, 1, (byte)(type | 0x80), 0, (byte)data.Length, (byte)(data.Length >> 8) }.Concat(data).ToArray();
+        byte[] buf = new byte[4096];
+        stream.Write(buf, 0, new lormeRex.Message().Msg_BuildResp(buf, type, lormeRex.MSG_ERROR_CODE_EN.MSG_OK, data, data.Length));
     }
 
     [Fact]
@@ -159,7 +160,7 @@ public class ServerTests
             // Its reply and three lists of 33 gateways in one write: more than the client's
             // 4096-byte buffer holds, so the last list comes in two reads.
             var stream = new MemoryStream();
-            stream.Write(Reply(2, new byte[0]), 0, 7);
+            WriteReply(stream, lormeRex.MSG_TYPE_EN.MSG_PC_ONLINE, new byte[0]);
             for (int list = 0; list < 3; list++)
             {
                 var data = new MemoryStream();
@@ -173,7 +174,7 @@ public class ServerTests
                     }
                     data.WriteByte(1);
                 }
-                stream.Write(Reply(8, data.ToArray()), 0, 7 + (int)data.Length);
+                WriteReply(stream, lormeRex.MSG_TYPE_EN.MSG_UPDATE_GATEWAY, data.ToArray());
             }
             pc.Send(stream.ToArray());
             Harness.WaitLog(r, "登录成功。");
