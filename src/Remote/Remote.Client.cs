@@ -136,9 +136,9 @@ namespace Remote
         {
             if (this.InvokeRequired)
             {
-                UpdateGwListDelegate aa = new UpdateGwListDelegate(Client_UpdateGwList);    //创建代理，指定代理方法
+                UpdateGwListDelegate updateDelegate = new UpdateGwListDelegate(Client_UpdateGwList);    //创建代理，指定代理方法
                 object[] objs = {data, dataLen};                                            //参数
-                this.BeginInvoke(aa, objs);                                                 //执行委托
+                this.BeginInvoke(updateDelegate, objs);                                                 //执行委托
                 return;
             }
 
@@ -228,8 +228,8 @@ namespace Remote
                 Log_StripStatus("正在登录[" + account + "]...");
 
                 /* 打包登录报文 */
-                Message response = new Message();
-                mNetInfo.sendLen = response.Msg_BuildOnlineReq(this.mNetInfo.sendBuf, version, account, md5Pwd);
+                Message request = new Message();
+                mNetInfo.sendLen = request.Msg_BuildOnlineReq(this.mNetInfo.sendBuf, version, account, md5Pwd);
 
                 /* 发送登录报文 */
                 Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -247,8 +247,8 @@ namespace Remote
             }
 
             /* 打包登出报文 */
-            Message response = new Message();
-            mNetInfo.sendLen = response.Msg_BuildOfflineReq(this.mNetInfo.sendBuf);
+            Message request = new Message();
+            mNetInfo.sendLen = request.Msg_BuildOfflineReq(this.mNetInfo.sendBuf);
 
             /* 发送登出报文 */
             Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -270,8 +270,8 @@ namespace Remote
                 (Math.Abs(System.Environment.TickCount - this.mLastKeepalive) >= CLIENT_KEEPALIVE_INTERVAL))
             {
                 /* 打包心跳报文 */
-                Message response = new Message();
-                mNetInfo.sendLen = response.Msg_BuildKeepAliveReq(this.mNetInfo.sendBuf);
+                Message request = new Message();
+                mNetInfo.sendLen = request.Msg_BuildKeepAliveReq(this.mNetInfo.sendBuf);
 
                 /* 发送心跳报文 */
                 Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -292,8 +292,8 @@ namespace Remote
             if (Math.Abs(System.Environment.TickCount - this.mLastUpdateGateway) >= CLIENT_UPDATE_GATEWAY_INTERVAL)
             {
                 /* 打包网关更新报文 */
-                Message response = new Message();
-                mNetInfo.sendLen = response.Msg_BuildUpdateGatewayReq(this.mNetInfo.sendBuf);
+                Message request = new Message();
+                mNetInfo.sendLen = request.Msg_BuildUpdateGatewayReq(this.mNetInfo.sendBuf);
 
                 /* 发送网关更新报文 */
                 Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -318,8 +318,8 @@ namespace Remote
                     Log_StripStatus("获取VPN服务器...");
 
                     /* 打包获取VPN服务器地址报文 */
-                    Message response = new Message();
-                    mNetInfo.sendLen = response.Msg_BuildGetVpnAddrReq(this.mNetInfo.sendBuf);
+                    Message request = new Message();
+                    mNetInfo.sendLen = request.Msg_BuildGetVpnAddrReq(this.mNetInfo.sendBuf);
 
                     /* 发送报文 */
                     Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -337,8 +337,8 @@ namespace Remote
             }
 
             /* 打包连接VPN报文 */
-            Message response = new Message();
-            mNetInfo.sendLen = response.Msg_BuildConnectVpnReq(this.mNetInfo.sendBuf, mConnectGwSn, mVpnAddress, mOpenvpn.Openvpn_LocalIp());
+            Message request = new Message();
+            mNetInfo.sendLen = request.Msg_BuildConnectVpnReq(this.mNetInfo.sendBuf, mConnectGwSn, mVpnAddress, mOpenvpn.Openvpn_LocalIp());
 
             /* 发送报文 */
             Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);
@@ -355,8 +355,8 @@ namespace Remote
             }
 
             /* 打包断开VPN报文 */
-            Message response = new Message();
-            mNetInfo.sendLen = response.Msg_BuildDisconnectVpnReq(this.mNetInfo.sendBuf, mConnectGwSn);
+            Message request = new Message();
+            mNetInfo.sendLen = request.Msg_BuildDisconnectVpnReq(this.mNetInfo.sendBuf, mConnectGwSn);
 
             /* 发送报文 */
             Client_TcpSend(this.mNetInfo.sendBuf, 0, this.mNetInfo.sendLen);

@@ -133,7 +133,7 @@ namespace Remote
             int recvLen = -1;
             byte[] sendBuf = new byte[4096];
             int sendLen = 0;
-            int temp = 0;
+            int timeoutCnt = 0;
             int keepLen = 0; //上次接收留下的不完整报文长度，在recvBuf开头
             int msgStart = 0;
             int msgLen = 0;
@@ -164,14 +164,14 @@ namespace Remote
                     else if (keepLen + recvLen < recvBuf.Length)
                     {
                         recvBuf[keepLen + recvLen] = 0;
-                        temp = 0;
+                        timeoutCnt = 0;
                     }
                     recvLen += keepLen;
                 }
                 catch (SocketException se)
                 {
                     Log_AppendLog(se.Message + gwSn, false);
-                    if (temp++ > 12)
+                    if (timeoutCnt++ > 12)
                     {
                         Log_AppendLog("网关【" + gwSn + "】超时断开", false);
                         break;
@@ -294,18 +294,18 @@ namespace Remote
         {
             if (this.InvokeRequired)
             {
-                AppendLogDelegate aa = new AppendLogDelegate(Log_AppendLog);    //创建代理，指定代理方法
+                AppendLogDelegate logDelegate = new AppendLogDelegate(Log_AppendLog);    //创建代理，指定代理方法
                 object[] objs = { log, show };                                        //参数
-                this.BeginInvoke(aa, objs);                                     //执行委托
+                this.BeginInvoke(logDelegate, objs);                                     //执行委托
                 return;
             }
 
-            string temp = "[" + DateTime.Now.ToString() + "]: " + log + "\r\n";
-            mLogObj.Write(temp, MsgType.Information); //写日志;
+            string line = "[" + DateTime.Now.ToString() + "]: " + log + "\r\n";
+            mLogObj.Write(line, MsgType.Information); //写日志;
 
             if (show == true)
             {
-                logs.Text += temp;
+                logs.Text += line;
                 logs.SelectionStart = logs.TextLength;
                 logs.ScrollToCaret();
                 if (logs.TextLength >= 32000)
@@ -319,9 +319,9 @@ namespace Remote
         {
             if (this.InvokeRequired)
             {
-                AppendLogDelegate aa = new AppendLogDelegate(Log_StripStatus);    //创建代理，指定代理方法
+                AppendLogDelegate logDelegate = new AppendLogDelegate(Log_StripStatus);    //创建代理，指定代理方法
                 object[] objs = { statStr, show };                                  //参数
-                this.BeginInvoke(aa, objs);                                     //执行委托
+                this.BeginInvoke(logDelegate, objs);                                     //执行委托
                 return;
             }
 

@@ -249,7 +249,7 @@ namespace Remote
             {
                 Setting settingDlg = new Setting(this, mServerAddr, mAccount, mPassword);
                 settingDlg.ShowDialog();
-                if (settingDlg.mReslut == true)
+                if (settingDlg.mResult == true)
                 {
                     Client_SaveConfig(settingDlg.mServer, settingDlg.mAccount, settingDlg.mPassword);
                 }
@@ -285,7 +285,7 @@ namespace Remote
         {
             Setting settingDlg = new Setting(this, mServerAddr, mAccount, mPassword);
             settingDlg.ShowDialog();
-            if (settingDlg.mReslut == true)
+            if (settingDlg.mResult == true)
             {
                 if (!mServerAddr.Equals(settingDlg.mServer) || !mAccount.Equals(settingDlg.mAccount) || !mPassword.Equals(settingDlg.mPassword))
                 {
@@ -390,8 +390,8 @@ namespace Remote
                 return;
             }
             Point pt = this.Location;
-            WaitDlg waitDLg = new WaitDlg(pt.X, this.Location.Y, this.ClientSize.Width, this.ClientSize.Height);
-            waitDLg.Wait_Start(waitDLg);
+            WaitDlg waitDlg = new WaitDlg(pt.X, this.Location.Y, this.ClientSize.Width, this.ClientSize.Height);
+            waitDlg.Wait_Start(waitDlg);
 
             //设置设备列表指定网关状态为正在连接
             Gateway_SetListState(gw_list.SelectedRows[0].Index, GwState.connecting);
@@ -427,7 +427,7 @@ namespace Remote
                 Route_Delete(key);
                 Route_Add(key, Gateway_GetVpnIp(mConnectGwSn));
 
-                waitDLg.Wait_End();
+                waitDlg.Wait_End();
                 Log_AppendLog("已连接到网关。");
             }
             else
@@ -439,7 +439,7 @@ namespace Remote
                 Gateway_SetListState(gw_list.SelectedRows[0].Index, GwState.disconnected);
                 Client_AddEvent(ClientEvent.UpdateGateway);
 
-                waitDLg.Wait_End();
+                waitDlg.Wait_End();
                 MessageBox.Show("连接失败。", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information);
             }
         }

@@ -7,7 +7,7 @@ namespace Remote
     //设置对话框：服务器地址、账号、密码
     public class Setting : Form
     {
-        public bool mReslut = false;
+        public bool mResult = false;
         public string mServer;
         public string mAccount;
         public string mPassword;
@@ -66,7 +66,7 @@ namespace Remote
             mServer = txt_server.Text.Trim();
             mAccount = txt_account.Text.Trim();
             mPassword = txt_password.Text;
-            mReslut = true;
+            mResult = true;
             this.DialogResult = DialogResult.OK;
             this.Close();
         }

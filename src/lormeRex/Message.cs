@@ -32,7 +32,7 @@ namespace lormeRex
         public int Msg_BuildResp(byte[] outBuf,MSG_TYPE_EN msgType,MSG_ERROR_CODE_EN errCode,byte[] data, int dataLen)
         {
             MSG_RESP_ST rspPack = new MSG_RESP_ST();
-            Common cmd = new Common();
+            Common cm = new Common();
             int respPackLen = 0;          /* 响应报文的总长度 */
 
 
@@ -53,7 +53,7 @@ namespace lormeRex
             rspPack.dataLen = (ushort)dataLen;
 
 
-            respPackLen = cmd.COM_StructToBytes(rspPack, outBuf);
+            respPackLen = cm.COM_StructToBytes(rspPack, outBuf);
 
 
             /* 返回实际长度，结构体按MSG_PACKET_LEN分配的长度，这里根据实际长度调整 */
@@ -95,7 +95,7 @@ namespace lormeRex
         {
             byte[] bArray;
 
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_ONLINE_ST onlinePack = new MSG_ONLINE_ST();
 
         
@@ -120,7 +120,7 @@ namespace lormeRex
             Array.Copy(bArray, onlinePack.password, Math.Min(bArray.Length, MSG_PASSWORD_LEN));
 
 
-            return cmd.COM_StructToBytes(onlinePack, outBuf);
+            return cm.COM_StructToBytes(onlinePack, outBuf);
         }
 
         /* 
@@ -131,12 +131,12 @@ namespace lormeRex
          */
         public int Msg_BuildOfflineReq(byte[] outBuf)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_HEAD_ST head = new MSG_HEAD_ST();
 
             Msg_BuildReqHead(ref head, MSG_TYPE_EN.MSG_PC_OFFLINE);
 
-            return cmd.COM_StructToBytes(head, outBuf);
+            return cm.COM_StructToBytes(head, outBuf);
         }
 
 
@@ -149,12 +149,12 @@ namespace lormeRex
          */
         public int Msg_BuildKeepAliveReq(byte[] outBuf)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_HEAD_ST head = new MSG_HEAD_ST();
 
             Msg_BuildReqHead(ref head, MSG_TYPE_EN.MSG_KEEP_ALIVE);
 
-            return cmd.COM_StructToBytes(head, outBuf);
+            return cm.COM_StructToBytes(head, outBuf);
         }
 
 
@@ -169,12 +169,12 @@ namespace lormeRex
          */
         public int Msg_BuildUpdateGatewayReq(byte[] outBuf)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_HEAD_ST head = new MSG_HEAD_ST();
 
             Msg_BuildReqHead(ref head, MSG_TYPE_EN.MSG_UPDATE_GATEWAY);
 
-            return cmd.COM_StructToBytes(head, outBuf);
+            return cm.COM_StructToBytes(head, outBuf);
         }
 
 
@@ -187,12 +187,12 @@ namespace lormeRex
          */
         public int Msg_BuildGetVpnAddrReq(byte[] outBuf)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_HEAD_ST head = new MSG_HEAD_ST();
 
             Msg_BuildReqHead(ref head, MSG_TYPE_EN.MSG_GET_VPN_ADDR);
 
-            return cmd.COM_StructToBytes(head, outBuf);
+            return cm.COM_StructToBytes(head, outBuf);
         }
 
 
@@ -208,7 +208,7 @@ namespace lormeRex
         public int Msg_BuildConnectVpnReq(byte[] outBuf, string gwSn, string vpnAddr, string pcVpnIp)
         {
             byte[] bArray;
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_CONNECT_VPN_ST connectPack = new MSG_CONNECT_VPN_ST();
 
             connectPack.gwSn = new byte[MSG_ACCOUNT_LEN];
@@ -224,7 +224,7 @@ namespace lormeRex
             bArray = System.Text.Encoding.Default.GetBytes(pcVpnIp);
             Array.Copy(bArray, connectPack.pcVpnIp, bArray.Length);
 
-            return cmd.COM_StructToBytes(connectPack, outBuf);
+            return cm.COM_StructToBytes(connectPack, outBuf);
         }
 
 
@@ -238,7 +238,7 @@ namespace lormeRex
         public int Msg_BuildDisconnectVpnReq(byte[] outBuf, string gwSn)
         {
             byte[] bArray;
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_DISCONNECT_VPN_ST disconnectPack = new MSG_DISCONNECT_VPN_ST();
 
             disconnectPack.gwSn = new byte[MSG_ACCOUNT_LEN];
@@ -248,7 +248,7 @@ namespace lormeRex
             Array.Copy(bArray, disconnectPack.gwSn, bArray.Length);
 
 
-            return cmd.COM_StructToBytes(disconnectPack, outBuf);
+            return cm.COM_StructToBytes(disconnectPack, outBuf);
         }
 
 
@@ -265,9 +265,9 @@ namespace lormeRex
          */
         public int Msg_BuildDataReq(byte[] outBuf,MSG_TYPE_EN msgType, ushort packetTotal, ushort packetCur, byte[] data, ushort dataLen)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
             MSG_DATA_ST reqPack = new MSG_DATA_ST();
-            int respPackLen = 0;          /* 请求报文的总长度 */
+            int reqPackLen = 0;          /* 请求报文的总长度 */
 
 
             reqPack.data = new byte[MSG_PACKET_LEN];
@@ -284,12 +284,12 @@ namespace lormeRex
             reqPack.dataLen = dataLen;
             Array.Copy(data, reqPack.data, dataLen);
 
-            respPackLen = cmd.COM_StructToBytes(reqPack, outBuf);
+            reqPackLen = cm.COM_StructToBytes(reqPack, outBuf);
 
             /* 调整消息的长度 */
-            respPackLen -= (MSG_PACKET_LEN - dataLen);
+            reqPackLen -= (MSG_PACKET_LEN - dataLen);
 
-            return respPackLen;
+            return reqPackLen;
         }
 
 
@@ -326,9 +326,9 @@ namespace lormeRex
          */
         public MSG_RESP_ST Msg_GetResp(byte[] data, int dataLen)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
 
-            MSG_RESP_ST respPack = (MSG_RESP_ST)cmd.COM_BytesToStruct(data, 0, dataLen, typeof(MSG_RESP_ST));
+            MSG_RESP_ST respPack = (MSG_RESP_ST)cm.COM_BytesToStruct(data, 0, dataLen, typeof(MSG_RESP_ST));
 
             if(true == Msg_ValidResp(respPack.head))
             {
@@ -354,9 +354,9 @@ namespace lormeRex
          */
         public MSG_ERROR_CODE_EN Msg_RespErrorCode(byte[] data, int dataLen)
         {
-            Common cmd = new Common();
+            Common cm = new Common();
 
-            MSG_RESP_ST respPack = (MSG_RESP_ST)cmd.COM_BytesToStruct(data, 0, dataLen, typeof(MSG_RESP_ST));
+            MSG_RESP_ST respPack = (MSG_RESP_ST)cm.COM_BytesToStruct(data, 0, dataLen, typeof(MSG_RESP_ST));
             
             return (MSG_ERROR_CODE_EN)respPack.errorCode;
         }
