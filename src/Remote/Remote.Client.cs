@@ -419,7 +419,7 @@ namespace Remote
                 this.mClientState = ClientState.Online;
                 this.mLastUpdateGateway = 0;
             }
-            Log_StripStatus("登录" + mErrString[(int)errCode]);
+            Log_StripStatus("登录" + mErrString[errCode]);
         }
 
         //心跳回复;
@@ -427,7 +427,7 @@ namespace Remote
         {
             if (errCode != (byte)MSG_ERROR_CODE_EN.MSG_OK)
             {
-                Log_StripStatus("心跳" + mErrString[(int)errCode]);
+                Log_StripStatus("心跳" + mErrString[errCode]);
                 Client_OfflineReq();
             }
         }
@@ -444,12 +444,12 @@ namespace Remote
         //获取VPN服务器地址回复;
         public void Client_GetVpnServerResp(byte errCode, byte[] data, ushort dataLen)
         {
-            Log_StripStatus("获取VPN服务器" + mErrString[(int)errCode]);
+            Log_StripStatus("获取VPN服务器" + mErrString[errCode]);
             if (errCode == (byte)MSG_ERROR_CODE_EN.MSG_OK)
             {
                 if (mOpenvpn.Openvpn_IsConnected() == false)
                 {
-                    mVpnAddress = Encoding.Default.GetString(data, 0, (int)dataLen).TrimEnd('\0');
+                    mVpnAddress = Encoding.Default.GetString(data, 0, dataLen).TrimEnd('\0');
                     mOpenvpn.Openvpn_Start(mVpnAddress, mAccount, mPassword);
                     Log_StripStatus("正在连接VPN...");
                 }

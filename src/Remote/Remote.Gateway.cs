@@ -87,7 +87,7 @@ namespace Remote
                         mClientSocket.Add(tmpSocket.RemoteEndPoint.ToString(), tmpSocket);
                         mClientRecvThread.Add(tmpSocket.RemoteEndPoint.ToString(), tmpThread);
                     }
-                    tmpThread.Start((object)tmpSocket);
+                    tmpThread.Start(tmpSocket);
                 }
             }
             catch (SocketException)
@@ -119,8 +119,7 @@ namespace Remote
         {
             lormeRex.Message message = new lormeRex.Message();
             byte[] body = new byte[4096];
-            int bodyLen = 0;
-            bodyLen = message.Msg_BuildDataReq(body, msgType, 0, 0, data, (ushort)dataLen);
+            int bodyLen = message.Msg_BuildDataReq(body, msgType, 0, 0, data, (ushort)dataLen);
             return Vpn_SendData(sock, body, bodyLen);
         }
 
@@ -620,7 +619,7 @@ namespace Remote
             uint curTime = (uint)Environment.TickCount;
             foreach (DataRow row in mGwDataTable.Select())
             {
-                if ((Convert.ToUInt32(curTime.ToString(), 10) - Convert.ToUInt32(row["time"].ToString(), 10)) >= 120000u)
+                if ((curTime - Convert.ToUInt32(row["time"].ToString(), 10)) >= 120000u)
                 {
                     GwState curState = (GwState)Convert.ToByte(row["state"].ToString());
                     if (curState != GwState.connected && curState != GwState.connecting)

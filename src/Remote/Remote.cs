@@ -360,7 +360,7 @@ namespace Remote
 
             byte state = Convert.ToByte(gw_list.CurrentRow.Cells["state"].Value.ToString());
 
-            if (state == 0)
+            if (state == (byte)GwState.offline)
             {
                 MessageBox.Show("设备不在线，无法连接。", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 return;
@@ -389,8 +389,7 @@ namespace Remote
                 MessageBox.Show("创建虚拟串口失败。", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 return;
             }
-            Point pt = this.Location;
-            WaitDlg waitDlg = new WaitDlg(pt.X, this.Location.Y, this.ClientSize.Width, this.ClientSize.Height);
+            WaitDlg waitDlg = new WaitDlg(this.Location.X, this.Location.Y, this.ClientSize.Width, this.ClientSize.Height);
             waitDlg.Wait_Start(waitDlg);
 
             //设置设备列表指定网关状态为正在连接
