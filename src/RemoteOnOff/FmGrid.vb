@@ -76,7 +76,7 @@ Public Class FmGrid
         RaiseEvent selected(e.RowIndex)
     End Sub
 
-    Private Sub DataGridView1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV1.CellContentClick
+    Private Sub DGV1_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DGV1.CellContentClick
 
 
         ' NewRowIndex excludes the blank new-row placeholder, and is -1 when rows cannot be added,

@@ -11,15 +11,15 @@ Public Class FmOnOff
     Public Structure WS
         Dim IP As String
         Dim MAC As String
-        Dim b As String
+        Dim Host As String
         Dim User As String
         Dim Pw As String
     End Structure
 
-    Private Function ping(ByVal strTarget As WS) As Boolean
+    Private Function ping(ByVal target As WS) As Boolean
         Dim IP As String
         Try
-            IP = strTarget.IP
+            IP = target.IP
 
             Dim pingSender As New System.Net.NetworkInformation.Ping
 
@@ -41,10 +41,10 @@ Public Class FmOnOff
         End Try
     End Function
 
-    Private Function Wol(ByVal strTarget As WS) As Integer
+    Private Function Wol(ByVal target As WS) As Integer
         Dim targetMAC As String
 
-        targetMAC = strTarget.MAC
+        targetMAC = target.MAC
         Try
 
             ' Wake On Lan の送信データ
@@ -99,14 +99,12 @@ Public Class FmOnOff
     ''' The default of 5 is the same value as RbFShutDown.Tag, so the command-line "off" does a
     ''' forced shutdown.
     ''' </summary>
-    Private Function ShutDown(ByVal strTarget As WS, Optional ByVal Params As Integer = 5) As String
+    Private Function ShutDown(ByVal target As WS, Optional ByVal Params As Integer = 5) As String
         Dim SD As ClShutdown = New ClShutdown
-        Dim Res As String
-        Res = SD.ShutDown1(strTarget.User, strTarget.Pw, strTarget.b, Params)
-        Return Res
+        Return SD.ShutDown1(target.User, target.Pw, target.Host, Params)
     End Function
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FmOnOff_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' 2重起動のチェック
         Dim thisP As Process = Process.GetCurrentProcess()
@@ -172,10 +170,10 @@ Public Class FmOnOff
                 'ℹ hostname user pw
                 If LCase(params(0)) = "off" Then
                     Dim winSys As WS
-                    winSys.b = params(1)
+                    winSys.Host = params(1)
                     winSys.User = params(2)
                     winSys.Pw = params(3)
-                    Dim res = "ShutDown " & winSys.b & " : " & ShutDown(winSys)
+                    Dim res = "ShutDown " & winSys.Host & " : " & ShutDown(winSys)
                     Console.WriteLine(res)
                     Me.Close()
                     Exit Sub
@@ -223,9 +221,9 @@ Public Class FmOnOff
         winSys = New WS
         winSys.User = TbUser.Text
         winSys.Pw = TbPw.Text
-        winSys.b = TbWs.Text
+        winSys.Host = TbWs.Text
         ' This passes 256 instead of the option chosen with the radio buttons.
-        TbRes.Text += "接続テスト" & winSys.b & " : " & ShutDown(winSys, 256) & vbCrLf
+        TbRes.Text += "接続テスト" & winSys.Host & " : " & ShutDown(winSys, 256) & vbCrLf
     End Sub
 
     Private Sub BtOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtOff.Click
@@ -233,8 +231,8 @@ Public Class FmOnOff
         winSys = New WS
         winSys.User = TbUser.Text
         winSys.Pw = TbPw.Text
-        winSys.b = TbWs.Text
-        TbRes.Text += mShutDownName & winSys.b & " : " & ShutDown(winSys, mShutDownOption) & vbCrLf
+        winSys.Host = TbWs.Text
+        TbRes.Text += mShutDownName & winSys.Host & " : " & ShutDown(winSys, mShutDownOption) & vbCrLf
     End Sub
 
     Private Sub TbIP_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TbIP.KeyPress
@@ -248,7 +246,7 @@ Public Class FmOnOff
 
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CbPW.CheckedChanged
+    Private Sub CbPW_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CbPW.CheckedChanged
         If CbPW.Checked = True Then
             TbPw.PasswordChar = "*"
         Else

@@ -90,7 +90,7 @@ Public Class FmGridTests
         ' The delete column's header and a row header remove nothing (Windows' grid raises
         ' CellContentClick for headers; Mono's does not, so the handler is called here).
         For Each cell In {New DataGridViewCellEventArgs(dgv.Columns("del").Index, -1), New DataGridViewCellEventArgs(-1, 0)}
-            GetType(FmGrid).GetMethod("DataGridView1_CellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid(), {dgv, cell})
+            GetType(FmGrid).GetMethod("DGV1_CellContentClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid(), {dgv, cell})
         Next
         Assert.Equal(4, dgv.Rows.Count)
         ' The last row, just above the new row, is removed too.
