@@ -6,17 +6,6 @@ namespace lormeRex
 {
     public class Message
     {
-        /*
-         * 函数名称： Msg_BuildResp
-         * 功能描述： 构建响应报文
-         *           有两种响应：
-         *           1）只有头的响应，比如收到在线请求后的响应
-         *           2）有附件数据的响应，比如收到控制消息后的响应
-         * 参数说明： outBuf --- 响应报文的缓冲区，调用者负责分配
-         *            msgType --- 响应报文类型
-         *            dataLen --- 附件数据长度；如果是只有头的响应，该参数设为0
-         * 返回值  ： 所构建报文的实际长度
-         */
         private static byte MSG_VERSION_CODE = 0x01;        /* 版本号 */
         private static byte MSG_TAG1         = 0xAA;        /* 标识 */
         private static byte MSG_TAG2         = 0xBB;        /* 标识 */
@@ -29,6 +18,17 @@ namespace lormeRex
         
         private static byte  MSG_TYPE_MASK   = 0x7f;
 
+        /*
+         * 函数名称： Msg_BuildResp
+         * 功能描述： 构建响应报文
+         *           有两种响应：
+         *           1）只有头的响应，比如收到在线请求后的响应
+         *           2）有附件数据的响应，比如收到控制消息后的响应
+         * 参数说明： outBuf --- 响应报文的缓冲区，调用者负责分配
+         *            msgType --- 响应报文类型
+         *            dataLen --- 附件数据长度；如果是只有头的响应，该参数设为0
+         * 返回值  ： 所构建报文的实际长度
+         */
         public int Msg_BuildResp(byte[] outBuf,MSG_TYPE_EN msgType,MSG_ERROR_CODE_EN errCode,byte[] data, int dataLen)
         {
             MSG_RESP_ST rspPack = new MSG_RESP_ST();
