@@ -162,18 +162,32 @@ public class RemoteAppTests
         {
             var r = Harness.Start();
             Harness.WaitLog(r, "登录成功。");
-            Harness.Pump(2500);     // no request of the client's is waiting for its reply
-            if (how == "tray")
+            Harness.Pump(2500);
+            // No request of the client's is due or waits for its reply, else the exit sends no 3
+            string[] intervals = { "CLIENT_KEEPALIVE_INTERVAL", "CLIENT_UPDATE_GATEWAY_INTERVAL", "CLIENT_GET_VPN_ADDR_INTERVAL" };
+            var saved = intervals.Select(name => Harness.Get(r, name)).ToArray();
+            foreach (var name in intervals)
+                Harness.SetStatic(name, int.MaxValue);
+            try
             {
-                r.notifyIcon1.ContextMenu.MenuItems[1].PerformClick();
-            }
-            else
-            {
-                using (var dialogs = new Dialogs(DialogResult.Yes))
+                Assert.True(Harness.WaitFor(() => Harness.Get(r, "mWorkState").ToString() != "Sended", 5000));
+                if (how == "tray")
                 {
-                    Harness.Find<Button>(r, "btn_exit").PerformClick();
-                    Assert.Equal(new[] { "确定退出吗？" }, dialogs.Texts);
+                    r.notifyIcon1.ContextMenu.MenuItems[1].PerformClick();
                 }
+                else
+                {
+                    using (var dialogs = new Dialogs(DialogResult.Yes))
+                    {
+                        Harness.Find<Button>(r, "btn_exit").PerformClick();
+                        Assert.Equal(new[] { "确定退出吗？" }, dialogs.Texts);
+                    }
+                }
+            }
+            finally
+            {
+                for (int i = 0; i < intervals.Length; i++)
+                    Harness.SetStatic(intervals[i], saved[i]);
             }
             Assert.True(r.IsDisposed);
             Assert.False(Harness.Listening(60944));
